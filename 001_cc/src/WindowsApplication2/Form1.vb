@@ -75,7 +75,7 @@ Public Class Form1
         ' This path resolves against the current working directory, unlike the StartupPath paths
         ' elsewhere.
         Me.titlepic.Image = New Bitmap("title.png")
-        Dim image As Image = Image.FromFile(Application.StartupPath + "\title.png")
+        Dim image As Image = Image.FromFile(Application.StartupPath + "/title.png")
         'Preferences Setup
         If System.IO.File.Exists(prefs) = False Then
             Dim prefstream As System.IO.FileStream = System.IO.File.Create(prefs)
@@ -137,7 +137,7 @@ Public Class Form1
             If orderby = "dbfirst" Then
                 querySQL = "SELECT * FROM ccdata ORDER BY ccfirst"
             ElseIf orderby = "dbspouse" Then
-                querySQL = "SELECT * FROM ccdata ORDER BY spouse"
+                querySQL = "SELECT * FROM ccdata ORDER BY ccspouse"
             ElseIf orderby = "dblast" Then
                 querySQL = "SELECT * FROM ccdata ORDER BY cclast"
             ElseIf orderby = "dbfamily" Then
