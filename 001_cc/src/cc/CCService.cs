@@ -10,26 +10,32 @@ namespace CC
     [ServiceContract]
     public interface ICCService
     {
+        [OperationContract]
         [WebGet(UriTemplate = "/GetBusSchedual/jason/{Departure}/{Service}/{Arival}/{Day}",
                ResponseFormat = WebMessageFormat.Json)]
         List<BServiceData> GetBusSchedual(string Departure, string Service, string Arival, string Day);
 
+        [OperationContract]
         [WebGet(UriTemplate = "/GetFromCities/json/{ali}",
                ResponseFormat = WebMessageFormat.Json)]
         List<string> GetFromCities(string ali);
 
+        [OperationContract]
         [WebGet(UriTemplate = "/GetBookingInfo/json/{City}/{Service}",
                ResponseFormat = WebMessageFormat.Json)]
         BookingInfo GetBookingInfo(string City, string Service);
 
+        [OperationContract]
         [WebGet(UriTemplate = "/GetServices/json/{ali}",
                ResponseFormat = WebMessageFormat.Json)]
         List<string> GetServices(string ali);
 
+        [OperationContract]
         [WebGet(UriTemplate = "/GetToCities/json/{city}/{service}",
                ResponseFormat = WebMessageFormat.Json)]
         List<string> GetToCities(string city, string service);
 
+        [OperationContract]
         [WebGet(UriTemplate = "/CarPool/json/{ali}",
                ResponseFormat = WebMessageFormat.Json)]
         List<string> GetAllCarsJson(string ali);
