@@ -10,10 +10,10 @@ using Microsoft.Win32;
 using System.Management;
 using HkeyTray.Properties;
 using HkeyTray.Hook;
-using GameFeetLib;
 using HkeyTray.Device;
 using HkeyTray.BrightnessFile;
 using System.Media;
+using static HkeyTray.Mode;
 
 using System.ServiceProcess;
 
@@ -267,6 +267,7 @@ namespace HkeyTray
             D3E_Sound_Timer.Tick += new EventHandler(D3E_Sound_Timer_Tick);
             Hook_Timer.Interval = 500;
             Hook_Timer.Tick += new EventHandler(Hook_Timer_Tick);
+            pwrNotify = new PowerNotify();
         }
 
         #region native

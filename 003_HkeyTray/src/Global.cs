@@ -8,6 +8,8 @@ using System.Diagnostics;
 using System.Threading;
 using System.ServiceProcess;
 using System.Collections.Generic;
+using HkeyTray.BrightnessFile;
+using static HkeyTray.Mode;
 
 namespace HkeyTray
 { 
@@ -736,5 +738,49 @@ namespace HkeyTray
                 GPUMOC2_Freq_User = "null";
             }
         }
+    }
+
+    /// <summary>
+    /// The hub through which every class reaches the others: Program.Main creates its objects.
+    /// </summary>
+    public static class Global
+    {
+        public const string KB_reg_path = "HKEY_CURRENT_USER\\Software\\ControlCenter2.0\\LED";
+        public const string KB_Perkey_reg_path = "HKEY_CURRENT_USER\\Software\\ControlCenter2.0\\LED\\PKB";
+
+        public static Features features;
+        public static WMI wmi;
+        public static MyDevice myDevice;
+        public static Brightness brightness;
+        public static BAT_PowerStatus BAT_PowerStatus;
+        public static XTU XTUInfo;
+        /// <summary>0 on the first run (no ControlCenter2.0 key yet), 1 after.</summary>
+        public static int HkeyStatus;
+
+        /// <summary>The control centre's pages, numbered as its command line opens them.</summary>
+        public enum CcPage
+        {
+            None,
+            SystemMonitor,
+            BasicSetting,
+            LEDDevice,
+            FlexiKey,
+            ExtraSetting,
+            BatteryRefresh
+        }
+    }
+
+    /// <summary>
+    /// The machine's devices and its current performance modes.
+    /// </summary>
+    public class MyDevice
+    {
+        public EC myEC = new EC();
+        public GPU myGPU = new GPU();
+        public LedKB myLedKB = new LedKB();
+        public LEDPerKey myLEDPerKey = new LEDPerKey();
+        public AirplaneMode myAirplaneMode = new AirplaneMode();
+        public ModeType CurrentMode = ModeType.entertainment;
+        public ModeType CurrentMode2 = ModeType.entertainment;
     }
 }
