@@ -559,22 +559,27 @@ namespace HkeyTray
         /// <summary>
         /// Each R is the slope between neighbouring curve points, in raw duty units (percent times
         /// 2.55) per unit of T, scaled by 16. With T1=40, D1=30, T2=60, D2=50 this gives
-        /// 20/20*2.55*16 = 40.8, stored as 41. Neighbouring T values must differ, because an equal
-        /// pair divides by zero.
+        /// 20/20*2.55*16 = 40.8, stored as 41. Neighbouring points at the same T are a vertical
+        /// step, taken over one degree.
         /// </summary>
+        private static int Rate(int dFrom, int dTo, int tFrom, int tTo)
+        {
+            return (int)Math.Round((double)(dTo - dFrom) / Math.Max(1, tTo - tFrom) * 2.55 * 16, 0);
+        }
+
         private void Load_FAN_Rxx()
         {
-            _Fan1.R12 = (int)Math.Round((double)(Fan1.D2 - Fan1.D1) / (double)(Fan1.T2 - Fan1.T1) * 2.55 * 16, 0);
-            _Fan1.R23 = (int)Math.Round((double)(Fan1.D3 - Fan1.D2) / (double)(Fan1.T3 - Fan1.T2) * 2.55 * 16, 0);
-            _Fan1.R34 = (int)Math.Round((double)(Fan1.D4 - Fan1.D3) / (double)(Fan1.T4 - Fan1.T3) * 2.55 * 16, 0);
+            _Fan1.R12 = Rate(Fan1.D1, Fan1.D2, Fan1.T1, Fan1.T2);
+            _Fan1.R23 = Rate(Fan1.D2, Fan1.D3, Fan1.T2, Fan1.T3);
+            _Fan1.R34 = Rate(Fan1.D3, Fan1.D4, Fan1.T3, Fan1.T4);
 
-            _Fan2.R12 = (int)Math.Round((double)(Fan2.D2 - Fan2.D1) / (double)(Fan2.T2 - Fan2.T1) * 2.55 * 16, 0);
-            _Fan2.R23 = (int)Math.Round((double)(Fan2.D3 - Fan2.D2) / (double)(Fan2.T3 - Fan2.T2) * 2.55 * 16, 0);
-            _Fan2.R34 = (int)Math.Round((double)(Fan2.D4 - Fan2.D3) / (double)(Fan2.T4 - Fan2.T3) * 2.55 * 16, 0);
+            _Fan2.R12 = Rate(Fan2.D1, Fan2.D2, Fan2.T1, Fan2.T2);
+            _Fan2.R23 = Rate(Fan2.D2, Fan2.D3, Fan2.T2, Fan2.T3);
+            _Fan2.R34 = Rate(Fan2.D3, Fan2.D4, Fan2.T3, Fan2.T4);
 
-            _Fan3.R12 = (int)Math.Round((double)(Fan3.D2 - Fan3.D1) / (double)(Fan3.T2 - Fan3.T1) * 2.55 * 16, 0);
-            _Fan3.R23 = (int)Math.Round((double)(Fan3.D3 - Fan3.D2) / (double)(Fan3.T3 - Fan3.T2) * 2.55 * 16, 0);
-            _Fan3.R34 = (int)Math.Round((double)(Fan3.D4 - Fan3.D3) / (double)(Fan3.T4 - Fan3.T3) * 2.55 * 16, 0);
+            _Fan3.R12 = Rate(Fan3.D1, Fan3.D2, Fan3.T1, Fan3.T2);
+            _Fan3.R23 = Rate(Fan3.D2, Fan3.D3, Fan3.T2, Fan3.T3);
+            _Fan3.R34 = Rate(Fan3.D3, Fan3.D4, Fan3.T3, Fan3.T4);
 
             string path = "Software\\ControlCenter2.0\\EC\\";
             RegistryKey ECKey = Registry.CurrentUser.CreateSubKey(path);

@@ -3676,12 +3676,12 @@ namespace HkeyTray
                 // This assignment only sets the private field; the registry writes below are what
                 // the getter sees.
                 Support_MAXQ_FAN = true;
-                // FanMode "5" is written only the first time support is recorded, so a later user
+                // FanMode 5 is written only the first time support is recorded, so a later user
                 // choice is kept.
                 if (Registry.CurrentUser.OpenSubKey("Software\\ControlCenter2.0\\EC").GetValue("SupportMaxQ_FAN") == null)
                 {
                     Registry.SetValue("HKEY_CURRENT_USER\\Software\\ControlCenter2.0\\EC\\", "SupportMaxQ_FAN", true);
-                    Registry.SetValue("HKEY_CURRENT_USER\\Software\\ControlCenter2.0\\EC\\", "FanMode", "5");
+                    Registry.SetValue("HKEY_CURRENT_USER\\Software\\ControlCenter2.0\\EC\\", "FanMode", 5);
                 }
 
             }

@@ -49,16 +49,16 @@ namespace HkeyTray
             Registry.SetValue(Global.KB_reg_path, "KBSpeed", 2);
             Registry.SetValue(Global.KB_Perkey_reg_path + @"\", "BreathStatus", 0);
             Registry.SetValue(Global.KB_Perkey_reg_path + @"\", "BlinkStatus", 0);
-            Registry.SetValue(Global.KB_Perkey_reg_path + @"\", "RipponStatus", 0);
+            Registry.SetValue(Global.KB_Perkey_reg_path + @"\", "RippleStatus", 0);
             Registry.SetValue(Global.KB_Perkey_reg_path + @"\", "Breath_R", 0);
             Registry.SetValue(Global.KB_Perkey_reg_path + @"\", "Breath_G", 0);
             Registry.SetValue(Global.KB_Perkey_reg_path + @"\", "Breath_B", 0);
             Registry.SetValue(Global.KB_Perkey_reg_path + @"\", "Blink_R", 0);
             Registry.SetValue(Global.KB_Perkey_reg_path + @"\", "Blink_G", 0);
             Registry.SetValue(Global.KB_Perkey_reg_path + @"\", "Blink_B", 0);
-            Registry.SetValue(Global.KB_Perkey_reg_path + @"\", "Rippon_R", 0);
-            Registry.SetValue(Global.KB_Perkey_reg_path + @"\", "Rippon_G", 0);
-            Registry.SetValue(Global.KB_Perkey_reg_path + @"\", "Rippon_B", 0);
+            Registry.SetValue(Global.KB_Perkey_reg_path + @"\", "Ripple_R", 0);
+            Registry.SetValue(Global.KB_Perkey_reg_path + @"\", "Ripple_G", 0);
+            Registry.SetValue(Global.KB_Perkey_reg_path + @"\", "Ripple_B", 0);
         }
 
         private void Read_Reg()
@@ -548,11 +548,11 @@ namespace HkeyTray
         public void Set_Perkey_Static_RGB(string id, byte R,byte G, byte B)
         {
             int RGB = ((R<<16) + (G<<8) + B);
-            Registry.SetValue(Global.KB_Perkey_reg_path, id, RGB, RegistryValueKind.DWord);
+            Registry.SetValue(Global.KB_Perkey_reg_path + @"\Static", id, RGB, RegistryValueKind.DWord);
         }
         public int Get_Perkey_Static_RGB(string id)
         {
-            return Convert.ToInt32(Registry.GetValue(Global.KB_Perkey_reg_path + @"\", id, "0").ToString());
+            return Convert.ToInt32(Registry.GetValue(Global.KB_Perkey_reg_path + @"\Static", id, "0").ToString());
         }
 
         public int Perkey_EffectMode

@@ -38,12 +38,18 @@ namespace HkeyTray
                 Global.myDevice.myGPU.OnFirstRun();
                 Global.myDevice.myLedKB.OnFirstRun();
                 Global.myDevice.myLEDPerKey.OnFirstRun();
+                // The entertainment preset that Mode loads starts as the default one.
+                Mode entertainment = new Mode(Mode.ModeType.def_entertainment);
+                entertainment.Name = Mode.ModeType.entertainment;
+                entertainment.Write2Reg();
             }
             Global.myDevice.myEC.UpdateCurrentFan();
             Global.myDevice.myLedKB.Init();
             Global.myDevice.myLEDPerKey.Init();
             Global.features.StartBatterCheck();
             trayIcon = new NotifyIcon { Icon = SystemIcons.Application, Text = "HkeyTray", Visible = true };
+            if (new BatteryControl().Check_Battery_replacement())
+                trayIcon.ShowBalloonTip(10000, "HkeyTray", "The battery has reached the end of its service life. Please have it replaced.", ToolTipIcon.Warning);
             Global.features.Hook_Timer.Start();
         }
     }
