@@ -1,0 +1,244 @@
+using System;
+using System.Diagnostics;
+using System.IO;
+using System.Management;
+using System.Reflection;
+using System.Runtime.InteropServices;
+using System.Windows.Forms;
+using HkeyTray;
+using HkeyTray.Hook;
+using Microsoft.Win32;
+using Xunit;
+
+/// <summary>
+/// The tray on its stand-ins (firmware, Windows DLLs), with its registry under the tests' own
+/// HOME (test.runsettings). Each test starts the tray as Program.Start does, then drives it
+/// through the receiver's command numbers, as the control centre does.
+/// </summary>
+public class TrayTests
+{
+    const string Root = "HKEY_CURRENT_USER\\Software\\ControlCenter2.0";
+    HookForm receiver;
+
+    [StructLayout(LayoutKind.Sequential)]
+    struct COPYDATASTRUCT
+    {
+        public IntPtr dwData;
+        public int cbData;
+        public IntPtr lpData;
+    }
+
+    static ManagementObject Firmware()
+    {
+        return new ManagementObject("root\\WMI", "GARNELIA_GET.InstanceName='ACPI\\PNP0C14\\0_0'", null);
+    }
+
+    static uint Read(uint index, uint subIndex = 0)
+    {
+        ManagementObject firmware = Firmware();
+        ManagementBaseObject args = firmware.GetMethodParameters("GetValue");
+        args["Index"] = index;
+        args["SubIndex"] = subIndex;
+        return (uint)firmware.InvokeMethod("GetValue", args, null)["Data"];
+    }
+
+    /// <summary>Starts the tray on a keyboard of the given type (package 13 byte 15).</summary>
+    void Start(byte keyboardType, bool firstRun)
+    {
+        ManagementObject firmware = Firmware();
+        ManagementBaseObject args = firmware.GetMethodParameters("GetPackage");
+        args["Index"] = 13u;
+        byte[] package13 = (byte[])((ManagementBaseObject)firmware.InvokeMethod("GetPackage", args, null)["Data"])["bytes"];
+        package13[15] = keyboardType;
+        args = firmware.GetMethodParameters("SetPackage");
+        args["Index"] = 13u;
+        args["Data"] = package13;
+        firmware.InvokeMethod("SetPackage", args, null);
+        if (firstRun)
+            Registry.CurrentUser.DeleteSubKeyTree("Software\\ControlCenter2.0", false);
+        Program.Start();
+        receiver = new HookForm();
+    }
+
+    void Send(int command, params byte[] data)
+    {
+        Send(0, command, data);
+    }
+
+    void Send(int wParam, int command, byte[] data)
+    {
+        IntPtr bytes = Marshal.AllocHGlobal(data.Length + 1);
+        Marshal.Copy(data, 0, bytes, data.Length);
+        IntPtr cds = Marshal.AllocHGlobal(Marshal.SizeOf(typeof(COPYDATASTRUCT)));
+        Marshal.StructureToPtr(new COPYDATASTRUCT { dwData = (IntPtr)command, cbData = data.Length, lpData = bytes }, cds, false);
+        object[] message = { Message.Create(IntPtr.Zero, 0x4A, (IntPtr)wParam, cds) };
+        typeof(HookForm).GetMethod("WndProc", BindingFlags.NonPublic | BindingFlags.Instance).Invoke(receiver, message);
+        Marshal.FreeHGlobal(cds);
+        Marshal.FreeHGlobal(bytes);
+    }
+
+    [Fact]
+    public void StartUpReadsTheFirmwareDataIntoTheRegistry()
+    {
+        Start(2, true);
+        Assert.Equal(3000, Registry.GetValue(Root + "\\EC\\Fan1", "rpm", null));
+        Assert.Equal(3200, Registry.GetValue(Root + "\\EC\\Fan2", "rpm", null));
+        Assert.Equal(2800, Registry.GetValue(Root + "\\EC\\Fan3", "rpm", null));
+        Assert.Equal(40, Registry.GetValue(Root + "\\EC\\Fan1", "T1", null));
+        Assert.Equal(30, Registry.GetValue(Root + "\\EC\\Fan1", "D1", null));
+        Assert.Equal(12048, Registry.GetValue(Root + "\\EC\\Battery", "Voltage", null));
+        Assert.Equal(2, Registry.GetValue(Root + "\\LED", "KBType", null));
+        Assert.Equal(1, Registry.GetValue(Root + "\\UI", "Support_Page_LEDDevice", null));
+        Assert.Equal(0, Global.myDevice.myEC.FanMode);
+        Assert.Equal("255_0_0", Registry.GetValue(Root + "\\LED", "KbLeft", null));
+        Assert.NotNull(Registry.CurrentUser.OpenSubKey("Software\\ControlCenter2.0\\entertainment"));
+    }
+
+    [Fact]
+    public void FanModeOffsetAndCustomCurveReachTheFirmware()
+    {
+        Start(2, true);
+        Send(261, 0, 20);
+        Assert.Equal(51u, Read(121, 14));
+        Assert.Equal(0u, Read(121, 1));
+        Assert.Equal(0, Global.myDevice.myEC.FanMode);
+
+        // A custom curve whose first two points share a temperature is a vertical step.
+        Registry.SetValue(Root + "\\EC\\Fan1", "T2", 40);
+        Send(261, 6, 0);
+        Assert.Equal(6u, Read(121, 1));
+        Assert.Equal(6, Global.myDevice.myEC.FanMode);
+        Assert.Equal(816, Registry.GetValue(Root + "\\EC\\Fan1", "R12", null));
+        byte[] curve = (byte[])Registry.GetValue(Root + "\\wmi", "WMI_14", null);
+        Assert.Equal(40, curve[2]);
+        Assert.Equal(0x03, curve[14]);
+        Assert.Equal(0x30, curve[15]);
+    }
+
+    [Fact]
+    public void MaxQFanSupportStoresAModeThatReadsBack()
+    {
+        Start(2, true);
+        Registry.CurrentUser.OpenSubKey("Software\\ControlCenter2.0\\EC", true).DeleteValue("SupportMaxQ_FAN");
+        byte[] package13 = (byte[])Registry.GetValue(Root + "\\wmi", "WMI_13", null);
+        package13[14] = 0x05;
+        Registry.SetValue(Root + "\\wmi", "WMI_13", package13);
+        Global.features.CheckNV_MaxQ();
+        Assert.Equal(5, Global.myDevice.myEC.FanMode);
+    }
+
+    [Fact]
+    public void KeyboardZoneColourModeAndBrightness()
+    {
+        Start(2, true);
+        byte[] leds = new byte[33];
+        leds[1] = 10; leds[2] = 20; leds[3] = 30;
+        leds[19] = 1; leds[25] = 1; leds[26] = 3; leds[27] = 1;
+        Send(3, 0, leds);
+        Assert.Equal("10_20_30", Registry.GetValue(Root + "\\LED", "KbLeft", null));
+        Assert.Equal(1, Registry.GetValue(Root + "\\LED", "KbMode", null));
+        Assert.Equal(143u, Read(103, 0xF4));
+
+        Send(526, 2);
+        Assert.Equal(95u, Read(103, 0xF4));
+        Assert.Equal(2, Registry.GetValue(Root + "\\LED", "KBbrightness", null));
+
+        Send(542);
+        Assert.Equal(10, Global.myDevice.myLedKB.DataToArray()[1]);
+    }
+
+    [Fact]
+    public void PerKeyEffectsAndStaticColours()
+    {
+        Start(3, true);
+        Assert.True(Global.features.SupportPerkeydKB);
+        Assert.Equal(0, Registry.GetValue(Root + "\\LED\\PKB", "RippleStatus", null));
+        Assert.Null(Registry.GetValue(Root + "\\LED\\PKB", "RipponStatus", null));
+
+        Send(532, 1, 2, 3);
+        Assert.Equal(1, Registry.GetValue(Root + "\\LED\\PKB", "EffectMode", null));
+        Assert.Equal(1, Registry.GetValue(Root + "\\LED\\PKB", "BreathStatus", null));
+        byte[] led = new byte[4];
+        LEDPerKey.GetLedData(0x0a, 0, led, 4);
+        Assert.Equal(new byte[] { 0xaa, 1, 2, 3 }, led);
+
+        Global.myDevice.myLEDPerKey.Set_Perkey_Static_RGB("1e", 7, 8, 9);
+        Send(531);
+        LEDPerKey.GetLedData(0x01, 0, led, 4);
+        Assert.Equal(new byte[] { 0x1e, 7, 8, 9 }, led);
+    }
+
+    [Fact]
+    public void PowerModePresetIsApplied()
+    {
+        Start(2, true);
+        Send(263, 3);
+        Assert.Equal(Mode.ModeType.performance, Global.myDevice.CurrentMode);
+        Assert.Equal(1u, Read(34));
+        Assert.Equal((30u << 8) | 0xff, Read(121, 0x18));
+
+        Send(263, 5);
+        Assert.Equal(Mode.ModeType.entertainment, Global.myDevice.CurrentMode);
+        Assert.Equal(1, Registry.GetValue(Root + "\\entertainment", "CCD", null));
+    }
+
+    [Fact]
+    public void TogglesReachTheFirmware()
+    {
+        Start(2, true);
+        Send(258, 0);
+        Assert.Equal(0, Global.features.GetTouchPad());
+        Send(258, 1);
+        Assert.Equal(1, Global.features.GetTouchPad());
+        Send(257, 0);
+        Assert.Equal(0, Global.features.GetCCD());
+        Send(262, 1);
+        Assert.Equal(1u, Read(121, 5));
+        Assert.Equal(1, Global.features.LeftWinKeys);
+
+        var log = new StringWriter();
+        var listener = new TextWriterTraceListener(log);
+        Trace.Listeners.Add(listener);
+        Send(264, 1);
+        Trace.Listeners.Remove(listener);
+        Assert.Contains("SetAirplaneMode 1", log.ToString());
+    }
+
+    [Fact]
+    public void BatteryAgeCheckWarnsPastTheOemLimit()
+    {
+        Start(2, true);
+        string oem = Path.Combine(Application.StartupPath, "oem.ini");
+        Assert.False(new BatteryControl().Check_Battery_replacement());
+        File.WriteAllText(oem, "[Other]\nBATExpirationNumber=3\n");
+        try
+        {
+            Assert.True(new BatteryControl().Check_Battery_replacement());
+            Assert.True(Read(0x79, 38) >= 3);
+            Assert.NotNull(Registry.GetValue(Root + "\\wmi", "WMI_7", null));
+        }
+        finally
+        {
+            File.Delete(oem);
+        }
+    }
+
+    [Fact]
+    public void GpuOverclockTakesItsNoDllBranch()
+    {
+        Start(2, true);
+        GPU gpu = Global.myDevice.myGPU;
+        gpu.GPUOC_Freq = 150;
+        gpu.Load_OC();
+        Assert.Equal(9999, gpu.GetGPU_Info());
+        Assert.Equal(150, gpu.GPUOC_Freq);
+    }
+
+    [Fact]
+    public void MessageBackToTheControlCentreFindsNoWindow()
+    {
+        Start(2, true);
+        Global.features.SendMessageToCC(2, 1, new byte[] { 0x0A, 3, 0, 0 });
+        Send(270, 2);
+    }
+}
