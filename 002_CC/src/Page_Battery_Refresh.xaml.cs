@@ -10,6 +10,7 @@ using System.Windows.Controls;
 using System.Windows.Media;
 using Forms = System.Windows.Forms;
 using static CC.other_Class;
+using PowerLineStatus = CC.other_Class.PowerLineStatus;
 
 namespace CC
 {

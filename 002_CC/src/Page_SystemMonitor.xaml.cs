@@ -6,21 +6,13 @@ using System.Windows.Media;
 using System.Windows.Threading;
 using Microsoft.Win32;
 using System.Runtime.InteropServices;
-using gfnWEBCAM;
 using System.Diagnostics.Eventing.Reader;
-using MiscLib;
 using CC;
-using PerfDisplayLib;
 using System.Linq.Expressions;
-using OSD;
 using System.Security.Permissions;
-using Intel.Overclocking;
-using ProcessorXtreme;
-using ProcessorXtreme.Views;
 using System.Runtime.InteropServices.ComTypes;
 using System.Security.Cryptography;
 using static CC.Page_OSD;
-using OSD.Views;
 using System.ServiceProcess;
 
 namespace CC

@@ -1,4 +1,3 @@
-using Audiodll;
 using CC.SystemMonitor;
 using System;
 using System.Collections.Generic;

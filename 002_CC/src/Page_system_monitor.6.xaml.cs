@@ -2,12 +2,7 @@ using System.CodeDom.Compiler;
 using System.Windows;
 using System.Windows.Controls;
 using System.Windows.Shapes;
-using CC.Audio;
 using CC.UControl;
-using CC.Utill;
-using CC.WebAPI;
-using DLL;
-using gamefeetlib;
 
 namespace CC
 {
@@ -624,6 +619,18 @@ namespace CC
             // Because of the "as" cast, Find<TextBlock>("x") on an element named "x" that is a
             // Label returns null rather than throwing InvalidCastException.
             return FindName(name) as T;
+        }
+
+        /// <summary>
+        /// Loads the page's layout (Page_system_monitor.xaml, markup without a class of its own),
+        /// takes its names as this page's, and binds them with ConnectLayout.
+        /// </summary>
+        private void InitializeComponent()
+        {
+            FrameworkElement layout = (FrameworkElement)Application.LoadComponent(new System.Uri("/CC;component/Page_system_monitor.xaml", System.UriKind.Relative));
+            NameScope.SetNameScope(this, NameScope.GetNameScope(layout));
+            Content = layout;
+            ConnectLayout();
         }
 
         /// <summary>

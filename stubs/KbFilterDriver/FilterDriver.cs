@@ -1,0 +1,54 @@
+// Stand-in for the keyboard and mouse filter driver that FlexiKey's Set2Driver programs (a device,
+// not to be had here). It is plain: it keeps the filter states and key assignments it is given,
+// and the key counts of a statistics run, which read back as they were counted.
+using System.Collections.Generic;
+
+namespace KbFilterDriver
+{
+    public static class FilterDriver
+    {
+        static readonly Dictionary<int, int> filters = new Dictionary<int, int>();
+        static readonly Dictionary<int, byte[]> keys = new Dictionary<int, byte[]>();
+        static readonly Dictionary<int, int> counts = new Dictionary<int, int>();
+        static bool counting;
+
+        /// <summary>device 1 keyboard, 2 mouse; state 0 off, 1 on, 2 cleared.</summary>
+        public static void SetFilter(int device, int state)
+        {
+            filters[device] = state;
+            if (state == 2)
+                keys.Clear();
+        }
+
+        /// <summary>Assigns an action to a key: keyCode, then the action's bytes.</summary>
+        public static void SetKey(int keyCode, byte[] action)
+        {
+            keys[keyCode] = action;
+        }
+
+        /// <summary>A key the filtered keyboard reports; counted while statistics run.</summary>
+        public static void KeyReported(int keyCode)
+        {
+            if (counting)
+                counts[keyCode] = (counts.ContainsKey(keyCode) ? counts[keyCode] : 0) + 1;
+        }
+
+        public static void StartStatistics()
+        {
+            counts.Clear();
+            counting = true;
+        }
+
+        public static bool StopStatistics()
+        {
+            bool wasCounting = counting;
+            counting = false;
+            return wasCounting;
+        }
+
+        public static Dictionary<int, int> ReadStatistics()
+        {
+            return new Dictionary<int, int>(counts);
+        }
+    }
+}
