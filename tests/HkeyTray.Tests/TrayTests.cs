@@ -195,6 +195,8 @@ public class TrayTests
         Send(262, 1);
         Assert.Equal(1u, Read(121, 5));
         Assert.Equal(1, Global.features.LeftWinKeys);
+        Send(259, 1);
+        Assert.Equal(1, Global.features.GetGPUSwitch());
 
         var log = new StringWriter();
         var listener = new TextWriterTraceListener(log);

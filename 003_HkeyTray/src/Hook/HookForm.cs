@@ -82,10 +82,14 @@ namespace HkeyTray.Hook
             {
                 case 257: features.SetCCD(data[0]); break;
                 case 258: features.SetTouchPad(data[0]); break;
+                case 259: features.SetGPUSwitch(data[0]); break;
+                case 260: features.SetLCD_BackLight(data[0]); break;
                 case 261: features.SetFanMode(data[0], data[1]); break;
                 case 262: features.SetLWinKey(data[0]); break;
                 case 263: SetMode(data[0]); break;
                 case 264: features.SetAirplaneMode(data[0]); break;
+                case 268: features.CcPageStatus = Global.CcPage.SystemMonitor; break;
+                case 269: features.CcPageStatus = Global.CcPage.None; break;
                 case 270: features.SetHeadPhone(data[0]); break;
                 case 271: features.IsCcOpen = true; break;
                 case 272: features.IsCcOpen = false; break;
