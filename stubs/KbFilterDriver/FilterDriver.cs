@@ -1,6 +1,6 @@
 // Stand-in for the keyboard and mouse filter driver that FlexiKey's Set2Driver programs (a device,
-// not to be had here). It is plain: it keeps the filter states and key assignments it is given,
-// and the key counts of a statistics run, which read back as they were counted.
+// not to be had here). It is plain: it keeps the filter states and key assignments it is given;
+// with no keyboard behind it, a statistics run counts no keys.
 using System.Collections.Generic;
 
 namespace KbFilterDriver
@@ -26,12 +26,6 @@ namespace KbFilterDriver
             keys[keyCode] = action;
         }
 
-        /// <summary>A key the filtered keyboard reports; counted while statistics run.</summary>
-        public static void KeyReported(int keyCode)
-        {
-            if (counting)
-                counts[keyCode] = (counts.ContainsKey(keyCode) ? counts[keyCode] : 0) + 1;
-        }
 
         public static void StartStatistics()
         {

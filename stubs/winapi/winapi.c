@@ -1,8 +1,8 @@
 /*
  * Stand-in for the Windows DLLs that HkeyTray calls through DllImport (kernel32, user32, setupapi,
  * powrprof, perkey_api, DataAddress), for Mono off Windows. Mono's dllmap in HkeyTray.exe.config
- * sends each of those DLL names here. Each function does the plain work: the INI calls read and
- * write the file; there is no other window, so FindWindow finds none; LoadLibrary finds none of
+ * sends each of those DLL names here. Each function does the plain work: the INI calls read the
+ * file; there is no other window, so FindWindow finds none; LoadLibrary finds none of
  * the vendor DLLs (GPU, THX, hp), so their callers take their no-DLL branches; the per-key
  * keyboard controller keeps the last state it was sent.
  * Strings come as UTF-8 (A entry points) or UTF-16 (W entry points), as Mono marshals them.
@@ -133,70 +133,21 @@ int GetPrivateProfileSectionW(const wchar16 *section, wchar16 *buf, int size, co
     return n;
 }
 
-/* Rewrites the file with key set in section (both created when missing). */
-int WritePrivateProfileStringA(const char *section, const char *key, const char *val, const char *file)
-{
-    FILE *f = open_ini(file, "r");
-    char *text = calloc(1, 1), line[1024];
-    size_t len = 0;
-    int in = 0, done = 0;
-#define APPEND(str) do { size_t l = strlen(str); text = realloc(text, len + l + 1); memcpy(text + len, str, l + 1); len += l; } while (0)
-    while (f && fgets(line, sizeof line, f)) {
-        char copy[1024];
-        snprintf(copy, sizeof copy, "%s", line);
-        trim(copy);
-        if (copy[0] == '[') {
-            if (in && !done) { APPEND(key); APPEND("="); APPEND(val); APPEND("\n"); done = 1; }
-            char *end = strchr(copy, ']');
-            if (end) *end = 0;
-            in = strcasecmp(copy + 1, section) == 0;
-        } else if (in && !done && strchr(copy, '=')) {
-            *strchr(copy, '=') = 0;
-            trim(copy);
-            if (strcasecmp(copy, key) == 0) { APPEND(key); APPEND("="); APPEND(val); APPEND("\n"); done = 1; continue; }
-        }
-        APPEND(line);
-    }
-    if (f) fclose(f);
-    if (!done) {
-        if (!in) { APPEND("["); APPEND(section); APPEND("]\n"); }
-        APPEND(key); APPEND("="); APPEND(val); APPEND("\n");
-    }
-    f = open_ini(file, "w");
-    if (f) { fputs(text, f); fclose(f); }
-    free(text);
-    return f != NULL;
-}
-
-int Wow64EnableWow64FsRedirection(int enable) { return 1; }
 void *LoadLibraryA(const char *name) { return NULL; }
-void *LoadLibraryW(const wchar16 *name) { return NULL; }
 void *GetProcAddress(void *module, const char *name) { return NULL; }
 int FreeLibrary(void *module) { return 1; }
 void *LocalFree(void *mem) { return NULL; }
 int Beep(int freq, int duration) { return 1; }
 
-/* OSVERSIONINFOA: size, major, minor, build, platform, then the service-pack text; Windows 10. */
-int GetVersionExA(int32_t *info)
-{
-    info[1] = 10; info[2] = 0; info[3] = 19045; info[4] = 2;
-    ((char *)(info + 5))[0] = 0;
-    return 1;
-}
-
 /* user32: this machine has no other window, so messages to it go nowhere. */
 int FindWindowA(const char *cls, const char *title) { return 0; }
-int FindWindowW(const wchar16 *cls, const wchar16 *title) { return 0; }
 int SendMessageA(int hwnd, int msg, int wparam, void *lparam) { return 0; }
-int PostMessageA(int hwnd, int msg, int wparam, void *lparam) { return 0; }
 void keybd_event(unsigned char vk, unsigned char scan, uint32_t flags, int extra) { }
-uint32_t MapVirtualKeyW(uint32_t code, uint32_t type) { return code; }
 
 /* setupapi: no device information set is to be had. */
 void *SetupDiGetClassDevsW(void *guid, const wchar16 *enumerator, void *parent, uint32_t flags) { return (void *)-1; }
 int SetupDiEnumDeviceInfo(void *set, uint32_t index, void *data) { return 0; }
 int SetupDiDestroyDeviceInfoList(void *set) { return 1; }
-int SetupDiChangeState(void *set, void *data) { return 0; }
 int SetupDiGetDeviceRegistryPropertyW(void *set, void *data, uint32_t prop, uint32_t *type, void *buf, uint32_t size, uint32_t *required) { return 0; }
 int CM_Get_DevNode_Status(int *status, int *problem, uint32_t devinst, int flags) { return 1; }
 
