@@ -56,17 +56,15 @@ public class SiteTests : IClassFixture<SiteHostFixture>
     [Fact]
     public void GetBusSchedualAnswersTheFareToTheArrivalCity()
     {
-        string schedule = site.Text("CCService.svc/GetBusSchedual/jason/Lahore/Niazi/Islamabad/Friday");
-        Assert.Equal("[{\"ArrivalCity\":\"Islamabad\",\"ArrivalTime\":\"10:00\",\"BusType\":\"Standard\",\"DepartureCity\":\"Lahore\",\"DepartureTime\":\"07:30\",\"Fare\":\"900\"}]", schedule);
+        string schedule = site.Text("CCService.svc/GetBusSchedual/jason/Islamabad/Daewoo/Peshawar/Sunday");
+        Assert.Equal("[{\"ArrivalCity\":\"Peshawar\",\"ArrivalTime\":\"15:30\",\"BusType\":\"Business\",\"DepartureCity\":\"Islamabad\",\"DepartureTime\":\"13:00\",\"Fare\":\"1100\"}]", schedule);
     }
 
     [Fact]
     public void GetBookingInfoAnswersTheServicesNumbersAndAddress()
     {
-        string booking = site.Text("CCService.svc/GetBookingInfo/json/Lahore/Niazi");
-        Assert.Contains("\"0300-2220002\"", booking);
-        Assert.Contains("\"042-2220002\"", booking);
-        Assert.Contains("\"Chungi Amar Sidhu, Lahore\"", booking);
+        string booking = site.Text("CCService.svc/GetBookingInfo/json/Islamabad/Rehber");
+        Assert.Equal("{\"Address\":\"Pir Wadhai, Islamabad\",\"BookingNo\":\"0300-4440004\",\"OtherNo\":\"051-4440004\"}", booking);
     }
 
     [Fact]

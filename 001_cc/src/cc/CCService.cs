@@ -40,7 +40,6 @@ namespace CC
                ResponseFormat = WebMessageFormat.Json)]
         List<string> GetAllCarsJson(string ali);
     }
-    [Serializable]
     public class BookingInfo
     {
             public string BookingNo { get; set; }
@@ -61,9 +60,7 @@ namespace CC
             // First throws InvalidOperationException when no service matches the name and city;
             // every lookup below needs this id.
             var sid = db.Services.Where(x => x.Name == Service && x.City == Departure).Select(x => x.Id).First();
-            // Takes the first fare row of the service, whatever its arrival, so the times below
-            // may belong to a different destination than Arival.
-            var fid = db.Fares.Where(x => x.ServiceID == sid).Select(x => x.Id).First();
+            var fid = db.Fares.Where(x => x.ServiceID == sid && x.Arrival == Arival).Select(x => x.Id).First();
            
 
             d.DepartureCity = Departure;
@@ -72,10 +69,9 @@ namespace CC
             d.DepartureTime = db.Schedules.Where(x => x.Fare_ID == fid).Select(x => x.Departure_Time).First();
             d.ArrivalCity = Arival;
             d.ArrivalTime = db.Schedules.Where(x => x.Fare_ID == fid).Select(x => x.Arrival_Time).First();
-            // Only this lookup filters by Arival; a service with no fare to that city makes First
-            // throw.
+            // A service with no fare to Arival makes First throw.
             d.Fare = db.Fares.Where(x => x.ServiceID == sid && x.Arrival == Arival).Select(x => x.Fareof).First();
-            d.BusType = db.Fares.Where(x => x.ServiceID == sid).Select(x => x.Type).First();
+            d.BusType = db.Fares.Where(x => x.ServiceID == sid && x.Arrival == Arival).Select(x => x.Type).First();
             // Always returns a one-element list; Day is accepted but never used.
             s.Add(d);
             return s;
