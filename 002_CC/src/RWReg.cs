@@ -108,10 +108,10 @@ namespace CC
         public int GPUOC2_Freq { set { Set(GPU, "GPUOC2_Freq", value); } }
         public int GPUMOC_Freq { set { Set(GPU, "GPUMOC_Freq", value); } }
         public int GPUMOC2_Freq { set { Set(GPU, "GPUMOC2_Freq", value); } }
-        public int GPU_CoreINC_MAX() { return Int(GPU, "GPU_CoreINC_MAX"); }
-        public int GPU_CoreINC_MIN() { return Int(GPU, "GPU_CoreINC_MIN"); }
-        public int GPU_VRAMINC_MAX() { return Int(GPU, "GPU_VRAMINC_MAX"); }
-        public int GPU_VRAMINC_MIN() { return Int(GPU, "GPU_VRAMINC_MIN"); }
+        public int GPU_CoreINC_MAX() { return Int(GPU, "GPUOCMax"); }
+        public int GPU_CoreINC_MIN() { return Int(GPU, "GPUOCMin"); }
+        public int GPU_VRAMINC_MAX() { return Int(GPU, "MEMOCMax"); }
+        public int GPU_VRAMINC_MIN() { return Int(GPU, "MEMOCMin"); }
 
         // Keyboard, as the tray's LedKB and LEDPerKey keep it.
         public int KBType() { return Int(LED, "KBType"); }

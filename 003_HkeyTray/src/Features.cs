@@ -3747,6 +3747,7 @@ namespace HkeyTray
                         // name exactly or it throws.
                         Global.myDevice.CurrentMode2 = (ModeType)Enum.Parse(typeof(ModeType), CurrentMode2Reg);
                         Global.XTUInfo.SetCPU_SituationalMode();
+                        Global.myDevice.myGPU.SetGPU_SituationalMode();
                     }                    
                 }
             }

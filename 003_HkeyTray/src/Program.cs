@@ -43,6 +43,11 @@ namespace HkeyTray
                 entertainment.Name = Mode.ModeType.entertainment;
                 entertainment.Write2Reg();
             }
+            // The GPU's name, ranges and IDs first: Load_Custom_INI stores them and the ranges, and
+            // the overclock check then re-applies the mode's offsets.
+            Global.myDevice.myGPU.GetGPU_Info();
+            Global.myDevice.myGPU.Load_Custom_INI();
+            Global.features.CheckCPU_GPU_OC();
             Global.myDevice.myEC.UpdateCurrentFan();
             Global.myDevice.myLedKB.Init();
             Global.myDevice.myLEDPerKey.Init();

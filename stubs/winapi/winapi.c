@@ -2,8 +2,9 @@
  * Stand-in for the Windows DLLs that HkeyTray calls through DllImport (kernel32, user32, setupapi,
  * powrprof, perkey_api, DataAddress), for Mono off Windows. Mono's dllmap in HkeyTray.exe.config
  * sends each of those DLL names here. Each function does the plain work: the INI calls read the
- * file; there is no other window, so FindWindow finds none; LoadLibrary finds none of
- * the vendor DLLs (GPU, THX, hp), so their callers take their no-DLL branches; the per-key
+ * file; there is no other window, so FindWindow finds none; LoadLibrary finds the GPU's
+ * library (its stand-in is nvgpu.c) but none of the other vendor DLLs (THX, hp), so their
+ * callers take their no-DLL branches; the per-key
  * keyboard controller keeps the last state it was sent.
  * Strings come as UTF-8 (A entry points) or UTF-16 (W entry points), as Mono marshals them.
  */
@@ -133,8 +134,10 @@ int GetPrivateProfileSectionW(const wchar16 *section, wchar16 *buf, int size, co
     return n;
 }
 
-void *LoadLibraryA(const char *name) { return NULL; }
-void *GetProcAddress(void *module, const char *name) { return NULL; }
+/* The GPU library (nvgpu.c) is the one vendor DLL found; its handle is its export lookup. */
+void *nvgpu_export(const char *name);
+void *LoadLibraryA(const char *name) { return strcasecmp(name, "NVGPU_DLL.dll") == 0 ? (void *)nvgpu_export : NULL; }
+void *GetProcAddress(void *module, const char *name) { return module == (void *)nvgpu_export ? nvgpu_export(name) : NULL; }
 int FreeLibrary(void *module) { return 1; }
 void *LocalFree(void *mem) { return NULL; }
 int Beep(int freq, int duration) { return 1; }

@@ -226,14 +226,21 @@ public class TrayTests
     }
 
     [Fact]
-    public void GpuOverclockTakesItsNoDllBranch()
+    public void StartReadsTheGpuAndTheStoredOffsetMakesAutoFanOverclock()
     {
         Start(2, true);
-        GPU gpu = Global.myDevice.myGPU;
-        gpu.GPUOC_Freq = 150;
-        gpu.Load_OC();
-        Assert.Equal(9999, gpu.GetGPU_Info());
-        Assert.Equal(150, gpu.GPUOC_Freq);
+        Registry.SetValue(Root + "\\GPU", "GPUOC_Freq", 150);
+        Registry.SetValue(Root + "\\GPU", "GPUMOC_Freq", 300);
+        Start(2, false);
+        Assert.Equal("Stand-in GPU", Registry.GetValue(Root + "\\GPU", "Name", null));
+        Assert.Equal(0x2520, Registry.GetValue(Root + "\\GPU", "ID", null));
+        Assert.Equal(200, Registry.GetValue(Root + "\\GPU", "GPUOCMax", null));
+        Assert.Equal(-100, Registry.GetValue(Root + "\\GPU", "GPUOCMin", null));
+        Assert.Equal(500, Registry.GetValue(Root + "\\GPU", "MEMOCMax", null));
+        Assert.Equal(-200, Registry.GetValue(Root + "\\GPU", "MEMOCMin", null));
+        Assert.Equal(1283, Global.myDevice.myGPU.NVBaseClock);
+        Send(261, 0, 0);
+        Assert.Equal(2u, Read(121, 1));
     }
 
     [Fact]

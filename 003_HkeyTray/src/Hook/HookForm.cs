@@ -171,9 +171,12 @@ namespace HkeyTray.Hook
             {
                 preset.Name = ModeType.entertainment;
                 preset.Write2Reg();
+                Global.myDevice.myGPU.Load_def_entertainment();
             }
             preset.SetAll();
             Global.myDevice.CurrentMode = preset.Name;
+            if (!Global.features.SupportNewMode)
+                Global.myDevice.myGPU.SetGPU_SituationalMode_NoSupportFn3();
         }
     }
 }
