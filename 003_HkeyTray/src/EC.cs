@@ -303,7 +303,7 @@ namespace HkeyTray
                 _battery.Voltage = ((_ECData_WMI12[8]) + (_ECData_WMI12[9] << 8));
                 // Sum of two little-endian 16-bit words, bytes 10–11 and bytes 12–13.
                 _battery.TotalCurrent = ((_ECData_WMI12[10]) + (_ECData_WMI12[11] << 8) + (_ECData_WMI12[12]) + (_ECData_WMI12[13] << 8));
-                _battery.Current = ((_ECData_WMI12[14]) + (_ECData_WMI12[9] << 15));
+                _battery.Current = ((_ECData_WMI12[14]) + (_ECData_WMI12[15] << 8));
 
                 return _battery;
             }

@@ -603,12 +603,10 @@ namespace HkeyTray
                     Data = 191; //lightest
                     break;
                 default:
-                    Data = 47;
+                    Data = 0;
                     break;
             }
             int wmiindex = 0xF4;
-            // The default case maps to 47, so Data is never 0 here. index is always stored,
-            // including values outside 1..4.
             if (Data != 0) {
                 _myKB._iKbBrightness = index;
             }

@@ -1,8 +1,10 @@
 // The firmware's register file, part of the firmware stand-in (see Management.cs): values by
 // method index and sub-index, and the data packages 7, 12, 13, 14 and 17. It starts as a machine
-// with three fans, a battery and a three-zone RGB keyboard, and lives as long as the process.
+// with three fans, a battery and a three-zone RGB keyboard, and lives as long as the process; it
+// also holds the Windows keys of the machine (HKLM) that the tray reads.
 using System;
 using System.Collections.Generic;
+using Microsoft.Win32;
 
 namespace System.Management
 {
@@ -23,8 +25,19 @@ namespace System.Management
 
         internal static byte Brightness = 80;
 
+        const string RadioState = "SYSTEM\\CurrentControlSet\\Control\\RadioManagement\\SystemRadioState";
+
         static Firmware()
         {
+            // The machine's own Windows keys that the tray reads: the radio state (0 radios on),
+            // which the radio switch (GetValue 109) flips; one wired network adapter; fast startup
+            // off.
+            using (RegistryKey radio = Registry.LocalMachine.CreateSubKey(RadioState))
+                if (radio.GetValue("") == null) radio.SetValue("", 0);
+            using (RegistryKey adapter = Registry.LocalMachine.CreateSubKey("SYSTEM\\CurrentControlSet\\Control\\Class\\{4D36E972-E325-11CE-BFC1-08002BE10318}\\0000"))
+                if (adapter.GetValue("DeviceInstanceID") == null) adapter.SetValue("DeviceInstanceID", "PCI\\VEN_10EC&DEV_8168\\1");
+            using (RegistryKey power = Registry.LocalMachine.CreateSubKey("SYSTEM\\CurrentControlSet\\Control\\Session Manager\\Power"))
+                if (power.GetValue("HiberbootEnabled") == null) power.SetValue("HiberbootEnabled", 0);
             packages[13] = Package(new Dictionary<int, byte>
             {
                 // zone colours left, mid, right
@@ -74,6 +87,9 @@ namespace System.Management
                 switch (method)
                 {
                     case "GetValue":
+                        if (index == 109)
+                            using (RegistryKey radio = Registry.LocalMachine.CreateSubKey(RadioState))
+                                radio.SetValue("", (int)radio.GetValue("", 0) == 0 ? 1 : 0);
                         uint value;
                         return registers.TryGetValue(Key(index, subIndex), out value) ? value : 0u;
                     case "SetValue":

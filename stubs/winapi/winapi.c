@@ -5,7 +5,7 @@
  * file; there is no other window, so FindWindow finds none; LoadLibrary finds the GPU's
  * library (its stand-in is nvgpu.c) but none of the other vendor DLLs (THX, hp), so their
  * callers take their no-DLL branches; the per-key
- * keyboard controller keeps the last state it was sent.
+ * keyboard controller keeps the last state it was sent and each key's colour.
  * Strings come as UTF-8 (A entry points) or UTF-16 (W entry points), as Mono marshals them.
  */
 #include <stdint.h>
@@ -164,16 +164,22 @@ uint32_t PowerGetActiveScheme(void *root, void **plan)
 }
 uint32_t PowerSetActiveScheme(void *root, const void *plan) { memcpy(active_plan, plan, 16); return 0; }
 
-/* perkey_api: the per-key keyboard controller keeps the last status of each command. */
+/* perkey_api: the per-key keyboard controller keeps the last status of each command, and each
+ * key's static colour (command 0x01), which command 0x00 with 12 clears; GetLedData(0x01, key)
+ * reads that colour. */
 static unsigned char led_status[256][4];
+static unsigned char key_colour[256][3];
 void *InitPerkeyIo(void) { return (void *)1; }
 void SetLEDStatus(unsigned char cmd, unsigned char d0, unsigned char d1, unsigned char d2, unsigned char d3)
 {
     led_status[cmd][0] = d0; led_status[cmd][1] = d1; led_status[cmd][2] = d2; led_status[cmd][3] = d3;
+    if (cmd == 0x01) { key_colour[d0][0] = d1; key_colour[d0][1] = d2; key_colour[d0][2] = d3; }
+    if (cmd == 0x00 && d0 == 12) memset(key_colour, 0, sizeof key_colour);
 }
 int GetLedData(unsigned char cmd, unsigned char type, unsigned char *arr, unsigned char size)
 {
-    for (int i = 0; i < size && i < 4; i++) arr[i] = led_status[cmd][i];
+    const unsigned char *from = cmd == 0x01 ? key_colour[type] : led_status[cmd];
+    for (int i = 0; i < size && i < (cmd == 0x01 ? 3 : 4); i++) arr[i] = from[i];
     return size;
 }
 

@@ -42,18 +42,24 @@ public class TrayTests
         return (uint)firmware.InvokeMethod("GetValue", args, null)["Data"];
     }
 
-    /// <summary>Starts the tray on a keyboard of the given type (package 13 byte 15).</summary>
-    void Start(byte keyboardType, bool firstRun)
+    /// <summary>Writes bytes into a firmware data package, from the given offset.</summary>
+    static void Poke(uint index, int offset, params byte[] bytes)
     {
         ManagementObject firmware = Firmware();
         ManagementBaseObject args = firmware.GetMethodParameters("GetPackage");
-        args["Index"] = 13u;
-        byte[] package13 = (byte[])((ManagementBaseObject)firmware.InvokeMethod("GetPackage", args, null)["Data"])["bytes"];
-        package13[15] = keyboardType;
+        args["Index"] = index;
+        byte[] package = (byte[])((ManagementBaseObject)firmware.InvokeMethod("GetPackage", args, null)["Data"])["bytes"];
+        bytes.CopyTo(package, offset);
         args = firmware.GetMethodParameters("SetPackage");
-        args["Index"] = 13u;
-        args["Data"] = package13;
+        args["Index"] = index;
+        args["Data"] = package;
         firmware.InvokeMethod("SetPackage", args, null);
+    }
+
+    /// <summary>Starts the tray on a keyboard of the given type (package 13 byte 15).</summary>
+    void Start(byte keyboardType, bool firstRun)
+    {
+        Poke(13, 15, keyboardType);
         if (firstRun)
             Registry.CurrentUser.DeleteSubKeyTree("Software\\ControlCenter2.0", false);
         Program.Start();
@@ -87,6 +93,7 @@ public class TrayTests
         Assert.Equal(40, Registry.GetValue(Root + "\\EC\\Fan1", "T1", null));
         Assert.Equal(30, Registry.GetValue(Root + "\\EC\\Fan1", "D1", null));
         Assert.Equal(12048, Registry.GetValue(Root + "\\EC\\Battery", "Voltage", null));
+        Assert.Equal(100, Registry.GetValue(Root + "\\EC\\Battery", "Current", null));
         Assert.Equal(2, Registry.GetValue(Root + "\\LED", "KBType", null));
         Assert.Equal(1, Registry.GetValue(Root + "\\UI", "Support_Page_LEDDevice", null));
         Assert.Equal(0, Global.myDevice.myEC.FanMode);
@@ -142,6 +149,9 @@ public class TrayTests
         Send(526, 2);
         Assert.Equal(95u, Read(103, 0xF4));
         Assert.Equal(2, Registry.GetValue(Root + "\\LED", "KBbrightness", null));
+        Send(526, 0);
+        Assert.Equal(0u, Read(103, 0xF4));
+        Assert.Equal(2, Registry.GetValue(Root + "\\LED", "KBbrightness", null));
 
         Send(542);
         Assert.Equal(10, Global.myDevice.myLedKB.DataToArray()[1]);
@@ -163,9 +173,13 @@ public class TrayTests
         Assert.Equal(new byte[] { 0xaa, 1, 2, 3 }, led);
 
         Global.myDevice.myLEDPerKey.Set_Perkey_Static_RGB("1e", 7, 8, 9);
+        Global.myDevice.myLEDPerKey.Set_Perkey_Static_RGB("1f", 4, 5, 6);
         Send(531);
-        LEDPerKey.GetLedData(0x01, 0, led, 4);
-        Assert.Equal(new byte[] { 0x1e, 7, 8, 9 }, led);
+        led = new byte[3];
+        LEDPerKey.GetLedData(0x01, 0x1e, led, 3);
+        Assert.Equal(new byte[] { 7, 8, 9 }, led);
+        LEDPerKey.GetLedData(0x01, 0x1f, led, 3);
+        Assert.Equal(new byte[] { 4, 5, 6 }, led);
     }
 
     [Fact]
@@ -198,12 +212,47 @@ public class TrayTests
         Send(259, 1);
         Assert.Equal(1, Global.features.GetGPUSwitch());
 
-        var log = new StringWriter();
-        var listener = new TextWriterTraceListener(log);
-        Trace.Listeners.Add(listener);
+        // The radio switch flips the radio state only when it differs from the one asked for.
         Send(264, 1);
-        Trace.Listeners.Remove(listener);
-        Assert.Contains("SetAirplaneMode 1", log.ToString());
+        Assert.Equal(1, Global.features.GetAirplaneMode());
+        Send(264, 1);
+        Assert.Equal(1, Global.features.GetAirplaneMode());
+        Send(264, 0);
+        Assert.Equal(0, Global.features.GetAirplaneMode());
+    }
+
+    [Fact]
+    public void TheSystemMonitorPageGetsLiveReadingsWhileItIsOpen()
+    {
+        Start(2, true);
+        Send(268);
+        Poke(12, 2, 0x0C, 0x80);
+        Pump(1300);
+        Assert.Equal(3200, Registry.GetValue(Root + "\\EC\\Fan1", "rpm", null));
+        Send(269);
+        Poke(12, 2, 0x0B, 0xB8);
+        Pump(1300);
+        Assert.Equal(3200, Registry.GetValue(Root + "\\EC\\Fan1", "rpm", null));
+    }
+
+    static void Pump(int milliseconds)
+    {
+        var until = DateTime.Now.AddMilliseconds(milliseconds);
+        while (DateTime.Now < until)
+        {
+            Application.DoEvents();
+            System.Threading.Thread.Sleep(20);
+        }
+    }
+
+    [Fact]
+    public void ClosingTheReceiverTellsTheFirmwareTheTrayShutsDown()
+    {
+        Start(2, true);
+        receiver.Show();
+        Assert.False(receiver.Visible);
+        receiver.Close();
+        Assert.Equal(8u, Read(121, 22));
     }
 
     [Fact]

@@ -30,16 +30,40 @@ namespace HkeyTray.Hook
         /// </summary>
         public bool SkipSetWmi;
 
+        /// <summary>
+        /// While the control centre's system monitor page is open, the live readings (fans,
+        /// battery) are refreshed at the page's pace, once a second.
+        /// </summary>
+        readonly Timer liveInfo = new Timer { Interval = 1000 };
+
         public HookForm()
         {
             Text = "HkeyTray";
             ShowInTaskbar = false;
             WindowState = FormWindowState.Minimized;
+            liveInfo.Tick += delegate
+            {
+                if (Global.features.CcPageStatus == Global.CcPage.SystemMonitor)
+                    Global.myDevice.myEC.UpdateLiveInfo();
+                else
+                    liveInfo.Stop();
+            };
+        }
+
+        /// <summary>
+        /// Show creates the window, so that it takes commands, but never makes it visible.
+        /// </summary>
+        protected override void SetVisibleCore(bool value)
+        {
+            if (!IsHandleCreated)
+                CreateHandle();
+            base.SetVisibleCore(false);
         }
 
         protected override void OnFormClosed(FormClosedEventArgs e)
         {
             // The tray is going away: the firmware's wake state becomes "shutdown in Hkey".
+            liveInfo.Dispose();
             if (!SkipSetWmi)
                 Global.features.UpdateWolStatus(true);
             base.OnFormClosed(e);
@@ -88,7 +112,7 @@ namespace HkeyTray.Hook
                 case 262: features.SetLWinKey(data[0]); break;
                 case 263: SetMode(data[0]); break;
                 case 264: features.SetAirplaneMode(data[0]); break;
-                case 268: features.CcPageStatus = Global.CcPage.SystemMonitor; break;
+                case 268: features.CcPageStatus = Global.CcPage.SystemMonitor; liveInfo.Start(); break;
                 case 269: features.CcPageStatus = Global.CcPage.None; break;
                 case 270: features.SetHeadPhone(data[0]); break;
                 case 271: features.IsCcOpen = true; break;
