@@ -83,14 +83,15 @@ namespace CC
             myCPUData.VR_Default = Default(102);
             int offset = (int)Default(34);
             myCPUData.voltage_offset = offset < 0 ? 65535 + offset : offset;
-            for (decimal v = 1.20m; v <= 1.50m; v += 0.05m)
+            // Memory voltages in mV, as the save sends them to the tray (command 273).
+            for (decimal v = 1200; v <= 1500; v += 50)
                 myMemoryData.Memory_Voltage_Support_Value.Add(v);
             for (int i = 0; i < myMemoryData.Memory_XMP_Profile.Length; i++)
             {
                 myMemoryData.Memory_XMP_Profile[i] = new XMP_Profile
                 {
                     tCL = Default(7), tRCD_tRP = Default(8), tRAS = Default(10), tFAW = Default(40), tRFC = Default(21),
-                    tRRD = Default(22), tRTP = Default(25), tWTR = Default(23), tWR = Default(11), tVoltage = 1.20m
+                    tRRD = Default(22), tRTP = Default(25), tWTR = Default(23), tWR = Default(11), tVoltage = 1200
                 };
             }
             Read_XTU_INFO();

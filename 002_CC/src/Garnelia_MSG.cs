@@ -53,7 +53,7 @@ namespace CC
     }
 
     /// <summary>
-    /// Command numbers and their data bytes (inventory: msg_codes.txt).
+    /// Command numbers and their data bytes, as the tray's receiver (HookForm) takes them.
     /// </summary>
     public class Garnelia_msg
     {

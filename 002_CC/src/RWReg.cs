@@ -118,8 +118,9 @@ namespace CC
         public int KB_language() { return Int(UI, "KB_language"); }
         public int KBStatus { get { return Int(LED, "KBStatus"); } }
         public int KBbrightness { get { return Int(LED, "KBbrightness"); } }
-        public int KBSleepTimer { get { return Int(LED, "KBSleepTimer"); } }
-        public int KBSleepTimerOn { get { return Int(LED, "KBSleepTimerOn"); } }
+        // The sleep timer, in seconds, under the current mode's key; a set sign bit or 0 is off.
+        public int KBSleepTimer { get { return Int(ModeKey, "KBSleepTimer") & int.MaxValue; } }
+        public int KBSleepTimerOn { get { return Int(ModeKey, "KBSleepTimer") > 0 ? 1 : 0; } }
         public int SelectBootEffect() { return Int(LED, "KBSelectBootEffect"); }
         public bool SupportSelectBootEffect() { return Int(LED, "SupportKBSelectBootEffect") == 1; }
         public int PerkeySpeed { get { return Int(LED, "KBSpeed"); } }

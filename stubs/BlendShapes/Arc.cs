@@ -63,8 +63,9 @@ namespace Microsoft.Expression.Shapes
                 double thickness = ArcThicknessUnit == UnitType.Percent ? radius * ArcThickness : ArcThickness;
                 double inner = Math.Max(0, radius - thickness);
                 Point centre = new Point(RenderSize.Width / 2, RenderSize.Height / 2);
-                double sweep = Math.Min(359.99, Math.Abs(EndAngle - StartAngle));
-                double from = Math.Min(StartAngle, EndAngle);
+                // Clockwise from StartAngle to EndAngle, past 360 when EndAngle is the smaller.
+                double sweep = Math.Min(359.99, EndAngle - StartAngle + (EndAngle < StartAngle ? 360 : 0));
+                double from = StartAngle;
                 var figure = new PathFigure { StartPoint = At(centre, radius, from), IsClosed = true };
                 figure.Segments.Add(new ArcSegment(At(centre, radius, from + sweep), new Size(radius, radius), 0, sweep > 180, SweepDirection.Clockwise, true));
                 figure.Segments.Add(new LineSegment(At(centre, inner, from + sweep), true));

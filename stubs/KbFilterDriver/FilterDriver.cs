@@ -2,13 +2,14 @@
 // not to be had here). It is plain: it keeps the filter states and key assignments it is given;
 // with no keyboard behind it, a statistics run counts no keys.
 using System.Collections.Generic;
+using System.Linq;
 
 namespace KbFilterDriver
 {
     public static class FilterDriver
     {
         static readonly Dictionary<int, int> filters = new Dictionary<int, int>();
-        static readonly Dictionary<int, byte[]> keys = new Dictionary<int, byte[]>();
+        static readonly Dictionary<(int device, int keyCode), byte[]> keys = new Dictionary<(int device, int keyCode), byte[]>();
         static readonly Dictionary<int, int> counts = new Dictionary<int, int>();
         static bool counting;
 
@@ -17,13 +18,14 @@ namespace KbFilterDriver
         {
             filters[device] = state;
             if (state == 2)
-                keys.Clear();
+                foreach (var key in keys.Keys.Where(k => k.device == device).ToList())
+                    keys.Remove(key);
         }
 
-        /// <summary>Assigns an action to a key: keyCode, then the action's bytes.</summary>
-        public static void SetKey(int keyCode, byte[] action)
+        /// <summary>Assigns an action to a key of a device (1 keyboard, 2 mouse): the action's bytes.</summary>
+        public static void SetKey(int device, int keyCode, byte[] action)
         {
-            keys[keyCode] = action;
+            keys[(device, keyCode)] = action;
         }
 
 

@@ -24,27 +24,27 @@ namespace CC.FlexiKey
         /// <summary>A macro: its key events, each as code (2 bytes), make/break and delay (2 bytes).</summary>
         public void SetMacroKey(KeyInfo key)
         {
-            FilterDriver.SetKey(key.KeyCode, Action(KeyGlobal.KeyActionType.keypress, Events(key.MacroKey)));
+            FilterDriver.SetKey((int)key.Device, key.KeyCode, Action(KeyGlobal.KeyActionType.keypress, Events(key.MacroKey)));
         }
 
-        /// <summary>Launches the program: its event id, then its path.</summary>
+        /// <summary>Launches the program: its event id (2 bytes), then its path.</summary>
         public void SetLaunchApp(KeyInfo key)
         {
             byte[] path = Encoding.Unicode.GetBytes(key.AppPath ?? "");
-            FilterDriver.SetKey(key.KeyCode, Action(KeyGlobal.KeyActionType.launch, new[] { (byte)key.AppEventId }.Concat(path)));
+            FilterDriver.SetKey((int)key.Device, key.KeyCode, Action(KeyGlobal.KeyActionType.launch, new[] { (byte)(key.AppEventId >> 8), (byte)key.AppEventId }.Concat(path)));
         }
 
         /// <summary>Types the text: the start key's events, the send key's events, then the text.</summary>
         public void SetTextMacro(KeyInfo key)
         {
             byte[] text = Encoding.Unicode.GetBytes(key.TextContent ?? "");
-            FilterDriver.SetKey(key.KeyCode, Action(KeyGlobal.KeyActionType.text,
+            FilterDriver.SetKey((int)key.Device, key.KeyCode, Action(KeyGlobal.KeyActionType.text,
                 Events(key.StartKey).Concat(new byte[] { 0xFF }).Concat(Events(key.SendKey)).Concat(new byte[] { 0xFF }).Concat(text)));
         }
 
         public void SetKeyDisable(KeyInfo key)
         {
-            FilterDriver.SetKey(key.KeyCode, Action(KeyGlobal.KeyActionType.disable, new byte[0]));
+            FilterDriver.SetKey((int)key.Device, key.KeyCode, Action(KeyGlobal.KeyActionType.disable, new byte[0]));
         }
 
         private static byte[] Action(KeyGlobal.KeyActionType type, IEnumerable<byte> data)
