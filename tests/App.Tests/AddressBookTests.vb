@@ -88,6 +88,14 @@ Public Class AddressBookTests
     End Sub
 
     <Fact>
+    Public Sub FileExitAsksToSaveAChangedBookThenClosesIt()
+        Dim book As Form1 = OpenBook()
+        Click(book.editbutton)
+        Assert.Equal("Save before exit?", LicenceTests.MessageCaption(Sub() book.menuexit.PerformClick()))
+        Assert.True(book.IsDisposed)
+    End Sub
+
+    <Fact>
     Public Sub GoFindsTheFamilyName()
         Dim book As Form1 = OpenBook()
         book.quickselect.Text = "Zoe Young"

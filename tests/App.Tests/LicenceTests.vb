@@ -17,7 +17,7 @@ Public Class LicenceTests
     ''' <summary>
     ''' Runs act, answering the message box it opens, and gives back that box's caption.
     ''' </summary>
-    Private Shared Function MessageCaption(ByVal act As Action) As String
+    Friend Shared Function MessageCaption(ByVal act As Action) As String
         Dim caption As String = Nothing
         Dim answer As New Timer With {.Interval = 200}
         AddHandler answer.Tick, Sub()

@@ -501,7 +501,7 @@ Public Class Form1
         Save()
         changed = 0
     End Sub
-    Private Sub exitbutton_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles exitbutton.Click
+    Private Sub exitbutton_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles exitbutton.Click, menuexit.Click
         If changed = 1 Then
             ' MsgBox returns a MsgBoxResult, stored here as its Integer value.
             Dim result As Integer = MsgBox("Do you want to save changes before you exit?", MsgBoxStyle.YesNo, "Save before exit?")

@@ -45,36 +45,47 @@ Partial Class Form4
         Me.btnstyle.DropDownStyle = System.Windows.Forms.ComboBoxStyle.DropDownList
         Me.btnstyle.Items.AddRange(New Object() {"Flat buttons", "Popup buttons", "Standard buttons", "System buttons"})
         Me.btnstyle.Location = New System.Drawing.Point(16, 16)
+        Me.btnstyle.Name = "btnstyle"
         Me.btnstyle.Size = New System.Drawing.Size(200, 21)
         Me.txtborder.DropDownStyle = System.Windows.Forms.ComboBoxStyle.DropDownList
         Me.txtborder.Items.AddRange(New Object() {"No label border", "Single label border", "3D label border"})
         Me.txtborder.Location = New System.Drawing.Point(16, 48)
+        Me.txtborder.Name = "txtborder"
         Me.txtborder.Size = New System.Drawing.Size(200, 21)
         Me.orderby.DropDownStyle = System.Windows.Forms.ComboBoxStyle.DropDownList
         Me.orderby.Items.AddRange(New Object() {"dbfirst", "dblast", "dbspouse", "dbfamily"})
         Me.orderby.Location = New System.Drawing.Point(16, 80)
+        Me.orderby.Name = "orderby"
         Me.orderby.Size = New System.Drawing.Size(200, 21)
         '
         'the six colour buttons
         '
         Me.emailclr.Location = New System.Drawing.Point(240, 16)
+        Me.emailclr.Name = "emailclr"
         Me.emailclr.Text = "E-mail"
         Me.navclr.Location = New System.Drawing.Point(240, 48)
+        Me.navclr.Name = "navclr"
         Me.navclr.Text = "Navigation"
         Me.ctrlclr.Location = New System.Drawing.Point(240, 80)
+        Me.ctrlclr.Name = "ctrlclr"
         Me.ctrlclr.Text = "Records"
         Me.sysclr.Location = New System.Drawing.Point(328, 16)
+        Me.sysclr.Name = "sysclr"
         Me.sysclr.Text = "System"
         Me.infoclr.Location = New System.Drawing.Point(328, 48)
+        Me.infoclr.Name = "infoclr"
         Me.infoclr.Text = "Info"
         Me.txtclr.Location = New System.Drawing.Point(328, 80)
+        Me.txtclr.Name = "txtclr"
         Me.txtclr.Text = "Labels"
         '
         'okbutton, closebutton
         '
         Me.okbutton.Location = New System.Drawing.Point(240, 120)
+        Me.okbutton.Name = "okbutton"
         Me.okbutton.Text = "OK"
         Me.closebutton.Location = New System.Drawing.Point(328, 120)
+        Me.closebutton.Name = "closebutton"
         Me.closebutton.Text = "Cancel"
         '
         'Form4
