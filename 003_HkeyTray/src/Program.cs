@@ -43,8 +43,8 @@ namespace HkeyTray
                 entertainment.Name = Mode.ModeType.entertainment;
                 entertainment.Write2Reg();
             }
-            // The GPU's name, ranges and IDs first: Load_Custom_INI stores them and the ranges, and
-            // the overclock check then re-applies the mode's offsets.
+            // The GPU's name, ranges and IDs first: Load_Custom_INI stores them and the ranges; the
+            // overclock check then runs the mode's GPU step and flags a stored overclock.
             Global.myDevice.myGPU.GetGPU_Info();
             Global.myDevice.myGPU.Load_Custom_INI();
             Global.features.CheckCPU_GPU_OC();

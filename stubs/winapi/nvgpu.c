@@ -10,7 +10,6 @@
 typedef uint16_t wchar16;
 
 int nvgpu_core_offset, nvgpu_memory_offset, nvgpu_lock_khz;
-static int selected;
 static const wchar16 name[] = { 'S','t','a','n','d','-','i','n',' ','G','P','U', 0 };
 
 int InitGPU_API(void) { return 0; }
@@ -25,7 +24,7 @@ int Get_Memory_range_max(void) { return 500; }
 int Get_Memory_range_min(void) { return -200; }
 int Get_NVDeviceID(int number) { return number == 0 ? 0x2520 : 0; }
 int Get_GPU_Base_Clock(void) { return 1283; }
-int Set_GPU_Number(int number) { if (number != 0) return -1; selected = number; return 0; }
+int Set_GPU_Number(int number) { return number == 0 ? 0 : -1; }
 int Set_CoreOC(int index, int offset) { if (index != 0) return -1; nvgpu_core_offset = offset; return 0; }
 int Set_MEMOC(int index, int offset) { if (index != 0) return -1; nvgpu_memory_offset = offset; return 0; }
 void Lock_Frequency(int index, int khz) { if (index == 0) nvgpu_lock_khz = khz; }
