@@ -22,6 +22,7 @@ namespace CC
         //---------------------------------------------- WMI Event -------------------------------------------------//
         int cc_WParam = 0;
         int Garnelia_WMI_Command = 0;
+        private readonly object msgLock = new object();
         DispatcherTimer SystemMonitor_timer = new DispatcherTimer();
 
         [StructLayout(LayoutKind.Sequential, Pack = 1)]
@@ -218,7 +219,7 @@ namespace CC
 
         private IntPtr WndProc(IntPtr hwnd, int msg, IntPtr wParam, IntPtr lParam, ref bool handled)
         {
-            cc_WParam = wParam.ToInt32();
+            int msgWParam = wParam.ToInt32();
 
 
             if (msg == 74) //(int)CWM.COPYDATA)
@@ -230,10 +231,18 @@ namespace CC
                     return IntPtr.Zero;
                 Byte[] copyBytes = new Byte[cdata.cbData];
                 RtlMoveMemory(copyBytes, cdata.lpData, cdata.cbData);
-                Garnelia_WMI_Command = cdata.dwData;
+                int msgCommand = cdata.dwData;
 
-                Thread workerProc = new Thread(ExecMessageCommand);
-                workerProc.Start(copyBytes);
+                Thread workerProc = new Thread(() =>
+                {
+                    lock (msgLock)
+                    {
+                        cc_WParam = msgWParam;
+                        Garnelia_WMI_Command = msgCommand;
+                        ExecMessageCommand(copyBytes);
+                    }
+                });
+                workerProc.Start();
             }
 
             return IntPtr.Zero;
@@ -481,7 +490,7 @@ namespace CC
         {
             ServiceController s = new ServiceController();
             s.ServiceName = "XTU3SERVICE"; //XTU3SERVICE //XTU3SERVICE //XTU3SERVICE
-            if (s.Status == ServiceControllerStatus.Running)
+            if (IsInstallXTU3SERVICE() && s.Status == ServiceControllerStatus.Running)
             {
                 CheckXTUService.Stop();
                 page_system_monitor.InitCPUXTU();
@@ -693,8 +702,8 @@ namespace CC
 
             this.Visibility = Visibility.Visible;
 
-            VB_main.Width = this.Width;
-            VB_main.Height = this.Height;
+            VB_main.Width = Double.NaN;
+            VB_main.Height = Double.NaN;
 
             Check_FullSrceen.IsChecked = true;
 
