@@ -349,7 +349,7 @@ namespace CC
                     // the age in whole years, truncated: a difference of 1100 gives 2.
                     int intdate = ((System.DateTime.Now.Year - 1980) * 512) + (System.DateTime.Now.Month * 32) + System.DateTime.Now.Day;
                     intdate= (intdate - myBatteryUtilityData.ManufacturerDate) / 512;
-                    if (myBattery_ini.WDate> intdate && intdate > myBattery_ini.RDate) { cmd = cmd.Replace("f", "1"); } else { cmd = cmd.Replace("f", "0"); }
+                    if (myBattery_ini.WDate < intdate && intdate < myBattery_ini.RDate) { cmd = cmd.Replace("f", "1"); } else { cmd = cmd.Replace("f", "0"); }
                 }
                 catch
                 {
@@ -412,7 +412,7 @@ namespace CC
             {
                 try
 				{
-                    if (myBattery_ini.RCycle < myBatteryUtilityData.CycleCount && myBatteryUtilityData.CycleCount < myBattery_ini.R1Cycle) { cmd = cmd.Replace("h", "1"); } else { cmd = cmd.Replace("h", "0"); }
+                    if (myBattery_ini.R1Cycle < myBatteryUtilityData.CycleCount && myBatteryUtilityData.CycleCount < myBattery_ini.RCycle) { cmd = cmd.Replace("h", "1"); } else { cmd = cmd.Replace("h", "0"); }
                 }
                 catch
                 {

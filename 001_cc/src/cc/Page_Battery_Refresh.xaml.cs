@@ -370,7 +370,7 @@ namespace CC
                     // uses the same packing.
                     int my_checkdate = (DateTime.Now.Year - 1980) * 512 + DateTime.Now.Month * 32 + DateTime.Now.Day;
                     my_checkdate = (my_checkdate - myBatteryUtilityData.ManufacturerDate) / 512;
-                    if (myBattery_ini.WDate > my_checkdate && my_checkdate > myBattery_ini.RDate)
+                    if (myBattery_ini.WDate < my_checkdate && my_checkdate < myBattery_ini.RDate)
                         condition = condition.Replace("f", "1");
                     else
                         condition = condition.Replace("f", "0");
@@ -438,7 +438,7 @@ namespace CC
             {
                 try
                 {
-                    if (myBattery_ini.R1Cycle < myBatteryUtilityData.Current_Capacity && myBatteryUtilityData.Current_Capacity < myBattery_ini.R1Cycle)
+                    if (myBattery_ini.R1Cycle < myBatteryUtilityData.CycleCount && myBatteryUtilityData.CycleCount < myBattery_ini.RCycle)
                         condition = condition.Replace("h", "1");
                     else
                         condition = condition.Replace("h", "0");
@@ -483,16 +483,16 @@ namespace CC
             myBattery_ini.RCapacity = Convert.ToInt16(Global.RW_ini.Read_Batery("Threshold", "ReplaceThresholdCapacity"));
             myBattery_ini.R1Capacity = Convert.ToInt16(Global.RW_ini.Read_Batery("Threshold", "Replace1ThresholdCapacity"));
 
-            myBattery_ini.RCycle = Convert.ToInt16(Global.RW_ini.Read_Batery("Threshold", "ReplaceThresholdCapacity"));
-            myBattery_ini.R1Cycle = Convert.ToInt16(Global.RW_ini.Read_Batery("Threshold", "ReplaceThresholdCapacity"));
+            myBattery_ini.RCycle = Convert.ToInt16(Global.RW_ini.Read_Batery("Threshold", "ReplaceThresholdCyclecount"));
+            myBattery_ini.R1Cycle = Convert.ToInt16(Global.RW_ini.Read_Batery("Threshold", "Replace1ThresholdCyclecount"));
 
-            myBattery_ini.RDate = Convert.ToInt16(Global.RW_ini.Read_Batery("Threshold", "ReplaceThresholdCapacity"));
+            myBattery_ini.RDate = Convert.ToInt16(Global.RW_ini.Read_Batery("Threshold", "ReplaceThresholdManufacturerdate"));
 
             myBattery_ini.WCapacity = Convert.ToInt16(Global.RW_ini.Read_Batery("Threshold", "WarningThresholdCapacity"));
             myBattery_ini.W1Capacity = Convert.ToInt16(Global.RW_ini.Read_Batery("Threshold", "Warning1ThresholdCapacity"));
 
             myBattery_ini.WCycle = Convert.ToInt16(Global.RW_ini.Read_Batery("Threshold", "WarningThresholdCyclecount"));
-            myBattery_ini.W1Cycle = Convert.ToInt16(Global.RW_ini.Read_Batery("Threshold", "WarningThresholdCyclecount"));
+            myBattery_ini.W1Cycle = Convert.ToInt16(Global.RW_ini.Read_Batery("Threshold", "Warning1ThresholdCyclecount"));
 
             myBattery_ini.WDate = Convert.ToInt16(Global.RW_ini.Read_Batery("Threshold", "WarningThresholdManufacturerdate"));
 
