@@ -181,10 +181,11 @@ namespace CC {
             }
 
             // Only the removed entry carried IsSelected, so once entry 0 is flagged the rebuild
-            // selects the first profile and sets iNowIndex to 0, which the LoadProfile call below
-            // uses.
+            // selects the first profile. iNowIndex is set to 0 first, so the selection the rebuild
+            // raises saves nothing over another profile.
             _profileInfo.RemoveAt(listBox_profile.SelectedIndex);
             _profileInfo[0].IsSelected = true;
+            iNowIndex = 0;
 
             Update_Profile_List();
             LoadProfile(iNowIndex);
@@ -192,7 +193,6 @@ namespace CC {
 
         /// <summary>
         /// A valid file replaces every profile and is then written over the main profile file.
-        /// LoadXml empties _profileInfo before it parses.
         /// </summary>
         private void ImportProfile() {
 
@@ -201,6 +201,7 @@ namespace CC {
             openFileDialog.Filter = "XML Files (*.xml)|*.xml";
             if (true == openFileDialog.ShowDialog()) {
                 if (true == LoadXml(openFileDialog.FileName)) {
+                    iNowIndex = _profileInfo.FindIndex(info => info.IsSelected);
                     Update_Profile_List();
                     FlexiKey.XmlRW.Save2Xml(_profileInfo, xmlFileName);
                 } else {
@@ -278,6 +279,7 @@ namespace CC {
             for (int i = 0; i < _profileInfo.Count; i++) {
                 UControl.UserControl_profile item = new UControl.UserControl_profile();
                 item.T_porfileName.Text = _profileInfo[i].ProfileName;
+                item.ImageFileName = _profileInfo[i].ProfileIconPath;
                 listBox_profile.Items.Add(item);
             }
             listBox_profile.Focus();
