@@ -169,10 +169,11 @@ namespace CC {
         /// <param name="CheckBoxName">key name</param>
         private void Load_Action_UI(string CheckBoxName) {            
             // Only CB_keyCode_ checkboxes and the mouse buttons have an entry in myKeyInfo. For
-            // any other name this returns without changing KeyInfo_CurrentIndex.
+            // any other name this sets KeyInfo_CurrentIndex to -1 and returns.
             int current_index = myKeyInfo.FindIndex(delegate (FlexiKey.KeyInfo key) {
                 return key.CheckBoxName.Equals(CheckBoxName);
             });
+            KeyInfo_CurrentIndex = current_index;
             if (current_index == -1) return;            
 
             KeyInfo_CurrentIndex = current_index;
