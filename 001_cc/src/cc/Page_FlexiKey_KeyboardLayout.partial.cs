@@ -213,11 +213,15 @@ namespace CC {
         /// Remove key group value and redefine all group index
         /// </summary>
         private void BTN_Delete_KeyGroup_Click(object sender, RoutedEventArgs e) {
-            // Removes every entry of the selected group, then renumbers the later groups so the
+            // Removes every entry of the clicked row's group, then renumbers the later groups so the
             // numbers stay contiguous. With groups 0,1,2,3, deleting 1 gives 0,2,3, and then
             // 0,1,2.
             Console.WriteLine("Delete ");
             int index = listBox_ExpressKey.SelectedIndex;
+            for (int g = 0; g < list_KeyGroups.Count; g++) {
+                if (list_KeyGroups[g].BTN_Delete_KeyGroup == sender) index = g;
+            }
+            if (-1 == index) return;
             for (int i=0;i< myKeyInfo[KeyInfo_CurrentIndex].MacroKey.Count;i++) {
                 if (myKeyInfo[KeyInfo_CurrentIndex].MacroKey[i].KeysGroup == index) {
                     // i-- makes up for RemoveAt shifting the next entry into this slot.
