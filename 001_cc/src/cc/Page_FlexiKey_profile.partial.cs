@@ -65,9 +65,10 @@ namespace CC {
         /// </summary>
         private bool LoadXml(string fileName) {
             if (false == System.IO.File.Exists(fileName)) return false;
-            _profileInfo.Clear();
-            if (false == FlexiKey.XmlRW.LoadXml(fileName, out _profileInfo)) return false;
-            if (0 == _profileInfo.Count) return false;
+            List<FlexiKey.ProfileInfo> loadedProfiles;
+            if (false == FlexiKey.XmlRW.LoadXml(fileName, out loadedProfiles)) return false;
+            if (0 == loadedProfiles.Count) return false;
+            _profileInfo = loadedProfiles;
             return true;
         }
         /// <summary>
@@ -116,8 +117,8 @@ namespace CC {
             FlexiKey.XmlRW.Save2Xml(_profileInfo, filename);
 
 
-            // Every save also reapplies the selected profile to the driver.
-            Set_Filiter_Driver();
+            // A save also reapplies the selected profile to the driver when that profile is stored.
+            if (_profileInfo.Count > 0 && listBox_profile.SelectedIndex < _profileInfo.Count) Set_Filiter_Driver();
         }
         /// <summary>
         /// Only keys with an action are stored. Keys set to none are left out of the profile.
@@ -156,6 +157,7 @@ namespace CC {
                         myKeyInfo[current_index].StartKey = loadInfo.StartKey;
                         if (null == loadInfo.TextContent) myKeyInfo[current_index].TextContent = "";
                         else myKeyInfo[current_index].TextContent = loadInfo.TextContent;
+                        myKeyInfo[current_index].Tip = loadInfo.Tip;
                         foreach (CheckBox child in canvas_kb.Children) {
                             if (child.Name == myKeyInfo[current_index].CheckBoxName) {
                                 child.BorderBrush = ActionType_color(myKeyInfo[current_index].ActionType);
