@@ -144,7 +144,7 @@ namespace CC {
             }
             foreach (CheckBox child in canvas_kb.Children)
             {
-                if (null == child.ToolTip) return;
+                if (null == child.ToolTip) continue;
                 if (child.ToolTip.ToString().Equals("0 time"))
                 {
                     CB_Quick_DIS0.IsEnabled = true;
