@@ -2349,8 +2349,11 @@ namespace CC
         {
             kbsleeptimer.TimerON = 1;
             this.Canvas_sleep_timer_btn.Visibility = Visibility.Visible;
+            if (kbsleeptimer.Timer < MIN_KB_SLEEP_TIME)
+                kbsleeptimer.Timer = MIN_KB_SLEEP_TIME;
             this.SetUISleepTimer(kbsleeptimer.Timer / 60 / 60, kbsleeptimer.Timer / 60 % 60, kbsleeptimer.Timer % 60);
-            // The length goes as two bytes, low byte first, after the value 255. For example, 300
+            // The length, raised to the minimum, goes as two bytes, low byte first, after the value
+            // 255. For example, 300
             // s is sent as 44, 1, since 1 × 256 + 44 = 300.
             Global.garnelia_msg.SendToHKTray(528, (byte)(255), (byte)(kbsleeptimer.Timer % 256), (byte)(kbsleeptimer.Timer / 256));
         }

@@ -2377,11 +2377,14 @@ namespace CC
         {
             kbsleeptimer.TimerON = (int)EcOffOn.ON;
             Canvas_sleep_timer_btn.Visibility = Visibility.Visible;
+            if (kbsleeptimer.Timer < MIN_KB_SLEEP_TIME)
+                kbsleeptimer.Timer = MIN_KB_SLEEP_TIME;
             SetUISleepTimer(kbsleeptimer.Timer / 60 / 60,
                             kbsleeptimer.Timer / 60 % 60,
                             kbsleeptimer.Timer % 60);
-            // Re-sends the stored seconds as low and high byte after 0xff. The combos are set
-            // first while sleep_timer_init is held false, so setting them sends nothing.
+            // Re-sends the stored seconds, raised to the minimum, as low and high byte after 0xff.
+            // The combos are set first while sleep_timer_init is held false, so setting them sends
+            // nothing.
             Global.garnelia_msg.SendToHKTray((int)Command.HK_KB_SLEEP_TIME_SET, 0xff,
                                     (byte)(kbsleeptimer.Timer % 256),
                                     (byte)(kbsleeptimer.Timer / 256));
