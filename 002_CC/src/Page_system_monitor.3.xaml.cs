@@ -237,11 +237,9 @@ namespace CC
                 SP_CPUsetList.Children.Remove(SP_VRset);
             }
             //CPU Voltage
-            if (SupportVoltage)
+            if (SupportVoltage && XTUInfo.TuningControls.Find(x => x.Id == 2) != null && XTUInfo.TuningControls.Find(x => x.Id == 34) != null)
             {
-                // With SupportVoltage set, controls 2 and 34 must both exist, as Find is used here
-                // without a null check. A nonzero active value on control 2 means override mode,
-                // zero means adaptive.
+                // A nonzero active value on control 2 means override mode, zero means adaptive.
                 if (XTUInfo.TuningControls.Find(x => x.Id == 2).ActiveValue != 0)
                 {
                     //BTN_CPUOverride

@@ -458,7 +458,7 @@ namespace CC
                 }
             }
 
-            if (SupportVoltage)
+            if (SupportVoltage && XTUInfo.TuningControls.Find(x => x.Id == 2) != null && XTUInfo.TuningControls.Find(x => x.Id == 34) != null)
             {
                 //CPU Voltage
                 if (XTUInfo.TuningControls.Find(x => x.Id == 2).ActiveValue != 0)
