@@ -26,7 +26,7 @@ namespace CC
                 kvp_GPUMinc.Add(i);
             }
 
-            this.slider_CoreInc.Maximum = kvp_GPUMinc.Count;
+            this.slider_CoreInc.Maximum = kvp_GPUMinc.Count - 1;
 
             this.T_CoreIncMin.Text = kvp_GPUMinc[0].ToString();
             this.T_CoreIncMax.Text = kvp_GPUMinc[kvp_GPUMinc.Count - 1].ToString();
@@ -42,7 +42,7 @@ namespace CC
                 kvp_VRAMinc.Add(i);
             }
 
-            slider_VRAMInc.Maximum = kvp_VRAMinc.Count;
+            slider_VRAMInc.Maximum = kvp_VRAMinc.Count - 1;
 
             T_MEMIncMin.Text = kvp_VRAMinc[0].ToString();
             T_MEMIncMax.Text = kvp_VRAMinc[kvp_VRAMinc.Count - 1].ToString();
@@ -59,12 +59,13 @@ namespace CC
                     kvp_GPUMinc1.Add(i);
                 }
 
-                slider_CoreInc1.Maximum = kvp_GPUMinc1.Count;
+                slider_CoreInc1.Maximum = kvp_GPUMinc1.Count - 1;
 
                 T_CoreIncMin1.Text = kvp_GPUMinc1[0].ToString();
                 T_CoreIncMax1.Text = kvp_GPUMinc1[kvp_GPUMinc1.Count - 1].ToString();
 
                 this.comboBox_GPUMinc1.ItemsSource = kvp_GPUMinc1;
+                Set_GPU_Number(1);
                 this.comboBox_GPUMinc1.Text = (Get_GPU_Overclock_range()).ToString();
 
                 List<decimal> kvp_VRAMinc1 = new List<decimal>();
@@ -74,13 +75,14 @@ namespace CC
                     kvp_VRAMinc1.Add(i);
                 }
 
-                slider_VRAMInc1.Maximum = kvp_VRAMinc1.Count;
+                slider_VRAMInc1.Maximum = kvp_VRAMinc1.Count - 1;
 
                 T_MEMIncMin1.Text = kvp_VRAMinc1[0].ToString();
                 T_MEMIncMax1.Text = kvp_VRAMinc1[kvp_VRAMinc1.Count - 1].ToString();
 
                 this.comboBox_VRAMinc1.ItemsSource = kvp_VRAMinc1;
                 this.comboBox_VRAMinc1.Text = Get_Memory_range().ToString();
+                Set_GPU_Number(0);
 
                 // With two GPUs only SP_G2 stays in the panel; with one, only SP_G0 stays.
                 SP_GPUOC.Children.Remove(SP_G0);
