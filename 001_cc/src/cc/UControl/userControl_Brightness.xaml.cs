@@ -175,6 +175,9 @@ namespace CC.UControl
                 if (value < 0) value = 0;
             }
             set_value_UI(value);
+
+            Brightness brightness = new Brightness();
+            brightness.Write_Brightness(value);
         }
 
         public void SetBackLightOFF()
