@@ -55,8 +55,9 @@ namespace CC.UControl
         public void Show(int icon, int msg)
         {
 
-            // Labels are reset on every call. Cancel visibility is not reset, and only cases 6 and
-            // 8 change it.
+            // Labels and Cancel visibility are reset on every call, and only cases 6 and
+            // 8 hide Cancel.
+            BTN_Cancel.Visibility = System.Windows.Visibility.Visible;
             BTN_OK.Content = Global.MultiLang.Translation("_OK");
             //取消
             BTN_Cancel.Content = Global.MultiLang.Translation("_Cancel");
