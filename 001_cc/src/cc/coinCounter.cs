@@ -3,6 +3,7 @@ using System.Collections.Generic;
 using System.Windows.Forms;
 using System.IO.Ports;
 using System.Threading;
+using System.Globalization;
 
 namespace CC
 {
@@ -199,6 +200,7 @@ namespace CC
                 
                 if (nPos == -1)
                 {
+                    serialPortCC.Close();
                     bSuccess = false;
                     return bSuccess;
                 }
@@ -362,7 +364,7 @@ namespace CC
             // "####.#" format keeps one decimal and drops the leading zero, and 2000 becomes "2".
             double dTime = Convert.ToDouble(nTime) / 1000; //Convert to seconds
 
-            SendCommand(":DWEL " + dTime.ToString("####.#"));
+            SendCommand(":DWEL " + dTime.ToString("####.#", CultureInfo.InvariantCulture));
         }
 
         // set the window value (ns) of CC
