@@ -91,7 +91,7 @@ namespace CC
                     SL_powerlimit1.DataContext = tmpList_2;
                     SL_powerlimit1.Maximum = tmpList_2.Count;
                     T_PL1Min.Text = tmpList_2[0].ToString();
-                    T_PL1Max.Text = tmpList_2[(tmpList_2.Count) - 2].ToString();
+                    T_PL1Max.Text = tmpList_2[(tmpList_2.Count) - 1].ToString();
                     comboBox_CPUPL1Minc.ItemsSource = tmpList_2;
                     SL_powerlimit2.DataContext = SL_powerlimit1.DataContext;
                     SL_powerlimit2.Maximum = SL_powerlimit1.Maximum;

@@ -25,6 +25,8 @@ namespace CC
             // Reused across blocks. The ratio blocks after Id 29 read whatever list was assigned
             // last, so their order matters.
             List<decimal> XTUvalueList = new List<decimal>();
+            // Supported values of the power-limit control (Id 48), shared by PL1 and PL2.
+            List<decimal> PLvalueList = new List<decimal>();
 
             //load settings
             if (SupportPL)
@@ -35,6 +37,7 @@ namespace CC
                 {
                     idefaultvalue = XTUInfo.TuningControls.Find(x => x.Id == 48).ActiveValue;
                     XTUvalueList = XTUInfo.TuningControls.Find(x => x.Id == 48).SupportedValues;
+                    PLvalueList = XTUvalueList;
                     var SettingValueList = new List<decimal>();
                     for (int i = 0; i < XTUvalueList.Count; i++)
                     {
@@ -52,7 +55,7 @@ namespace CC
                     // Needs at least one non-sentinel value. An empty SettingValueList makes the
                     // indexer throw ArgumentOutOfRangeException.
                     T_PL1Min.Text = SettingValueList[0].ToString();
-                    T_PL1Max.Text = SettingValueList[SettingValueList.Count - 2].ToString();
+                    T_PL1Max.Text = SettingValueList[SettingValueList.Count - 1].ToString();
                     comboBox_CPUPL1Minc.ItemsSource = SettingValueList;
 
                     SL_powerlimit2.DataContext = SL_powerlimit1.DataContext;
@@ -122,7 +125,7 @@ namespace CC
                         idefaultvalue = (decimal)XTUInfo.myCPUData.PL2_Default / 1000;
                     }
 
-                    if (idefaultvalue == XTUvalueList[0])
+                    if (PLvalueList.Count > 0 && idefaultvalue == PLvalueList[0])
                     {
                         comboBox_CPUPL2Minc.Text = XTUInfo.myCPUData.PL2_Default.ToString();
                         XTUInfo.myCPUData.Current_PL2 = (int)XTUInfo.myCPUData.PL2_Default;
