@@ -420,14 +420,14 @@ namespace CC
 
             if (RB_MEM_Default.IsChecked == false)
             {
-                _memoc = false;
+                _memoc = true;
             }
             else
             {
-                _memoc = true;
+                _memoc = false;
             }
 
-            // _memoc is true only when Default is checked, and it is passed to
+            // _memoc is true only when Default is not checked, and it is passed to
             // Update_FanAuto_Status with 2.
             Update_FanAuto_Status(2, _memoc);
 

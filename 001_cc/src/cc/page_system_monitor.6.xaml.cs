@@ -297,9 +297,9 @@ namespace CC
             bool rebootRequired = false;
             int item = 0;
             bool s;
-            // This is true for Default and also when IsChecked is null, because a nullable bool
-            // compared with != false is true for null.
-            _memoc = (RB_MEM_Default.IsChecked != false);
+            // This is true for any profile other than Default and also when IsChecked is null,
+            // because a nullable bool compared with != true is true for null.
+            _memoc = (RB_MEM_Default.IsChecked != true);
             Update_FanAuto_Status(2, _memoc);
             if (RB_MEM_Default.IsChecked == true)
             {
