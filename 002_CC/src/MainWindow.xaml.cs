@@ -399,8 +399,8 @@ namespace CC
             this.WindowState = System.Windows.WindowState.Maximized;
 
             this.Visibility = Visibility.Visible;
-            VB_main.Width = this.Width;
-            VB_main.Height = this.Height;
+            VB_main.Width = System.Double.NaN;
+            VB_main.Height = System.Double.NaN;
             Check_FullSrceen.IsChecked = true;
             Global.RW_REG.window_FullSrceen = 1;
         }
@@ -598,6 +598,7 @@ namespace CC
         #region WMI defind
         int cc_WParam;
         private int Garnelia_WMI_Command;
+        private readonly object msgLock = new object();
         private void window_Closed(object sender, EventArgs e)
         {
             Global.garnelia_msg.SendToHKTray(272);
@@ -660,10 +661,10 @@ namespace CC
 
         private IntPtr WndProc(IntPtr hwnd, int msg, IntPtr wParam, IntPtr lParam, ref bool handled)
         {
-            // This is stored for every message, not only WM_COPYDATA. ExecMessageCommand branches
+            // This is read for every message, not only WM_COPYDATA. ExecMessageCommand branches
             // on it when it runs on the worker thread: 2 means hotkey data and 3 means the
             // keyboard LED array.
-            cc_WParam = wParam.ToInt32();
+            int msgWParam = wParam.ToInt32();
             // 0x4A is WM_COPYDATA, which the tray service uses to pass hotkey and keyboard-light
             // data to this window.
             if (msg == 0x4A)
@@ -678,7 +679,7 @@ namespace CC
                     return IntPtr.Zero;
                 byte[] mydata = new byte[cds.cbData];
                 // Kept for Get_Hotkey_Info, where it becomes the high byte of the event code.
-                Garnelia_WMI_Command = cds.dwData;
+                int msgCommand = cds.dwData;
 
                 // Copy the payload now. The sender's buffer for WM_COPYDATA is only valid while
                 // this message is being handled, and the worker thread below runs after that.
@@ -687,19 +688,27 @@ namespace CC
                 RtlMoveMemory(mydata, cds.lpData, (int)cds.cbData);
                 // Processing runs off the UI thread. Update_Event marshals every control change
                 // back through the dispatcher.
-                Thread t2 = new Thread(new ParameterizedThreadStart(ExecMessageCommand));
-                t2.Start(mydata);
+                Thread t2 = new Thread(() =>
+                {
+                    lock (msgLock)
+                    {
+                        cc_WParam = msgWParam;
+                        Garnelia_WMI_Command = msgCommand;
+                        ExecMessageCommand(mydata);
+                    }
+                });
+                t2.Start();
             }
 
             return IntPtr.Zero;
         }
         void CheckXTUService_Tick(object sender, EventArgs e)
       {
-         // Status throws InvalidOperationException if no service with this name exists. This tick
-         // does not catch it.
+         // Status throws InvalidOperationException if no service with this name exists, so the
+         // tick checks that the service is installed first.
          ServiceController childService = new ServiceController();
          childService.ServiceName = "XTU3SERVICE";
-         if (childService.Status == ServiceControllerStatus.Running)
+         if (IsInstallXTU3SERVICE() && childService.Status == ServiceControllerStatus.Running)
          {
             CheckXTUService.Stop();
             page_system_monitor.InitCPUXTU();
