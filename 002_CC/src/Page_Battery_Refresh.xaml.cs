@@ -451,13 +451,13 @@ namespace CC
             // -32768..32767. Nothing here catches it, so the exception reaches the caller of init.
             myBattery_ini.RCapacity = Convert.ToInt16(Global.RW_ini.Read_Batery("Threshold", "ReplaceThresholdCapacity"));
             myBattery_ini.R1Capacity = Convert.ToInt16(Global.RW_ini.Read_Batery("Threshold", "Replace1ThresholdCapacity"));
-            myBattery_ini.RCycle = Convert.ToInt16(Global.RW_ini.Read_Batery("Threshold", "ReplaceThresholdCapacity"));
-            myBattery_ini.R1Cycle = Convert.ToInt16(Global.RW_ini.Read_Batery("Threshold", "ReplaceThresholdCapacity"));
-            myBattery_ini.RDate = Convert.ToInt16(Global.RW_ini.Read_Batery("Threshold", "ReplaceThresholdCapacity"));
+            myBattery_ini.RCycle = Convert.ToInt16(Global.RW_ini.Read_Batery("Threshold", "ReplaceThresholdCyclecount"));
+            myBattery_ini.R1Cycle = Convert.ToInt16(Global.RW_ini.Read_Batery("Threshold", "Replace1ThresholdCyclecount"));
+            myBattery_ini.RDate = Convert.ToInt16(Global.RW_ini.Read_Batery("Threshold", "ReplaceThresholdManufacturerdate"));
             myBattery_ini.WCapacity = Convert.ToInt16(Global.RW_ini.Read_Batery("Threshold", "WarningThresholdCapacity"));
             myBattery_ini.W1Capacity = Convert.ToInt16(Global.RW_ini.Read_Batery("Threshold", "Warning1ThresholdCapacity"));
             myBattery_ini.WCycle = Convert.ToInt16(Global.RW_ini.Read_Batery("Threshold", "WarningThresholdCyclecount"));
-            myBattery_ini.W1Cycle = Convert.ToInt16(Global.RW_ini.Read_Batery("Threshold", "WarningThresholdCyclecount"));
+            myBattery_ini.W1Cycle = Convert.ToInt16(Global.RW_ini.Read_Batery("Threshold", "Warning1ThresholdCyclecount"));
             myBattery_ini.WDate = Convert.ToInt16(Global.RW_ini.Read_Batery("Threshold", "WarningThresholdManufacturerdate"));
             myBattery_ini.Replace_condition = Global.RW_ini.Read_Batery("Criteria", "Replace");
             myBattery_ini.Warning_condition = Global.RW_ini.Read_Batery("Criteria", "Warning");
