@@ -575,18 +575,20 @@ namespace CC
                 return false;
             }
 
-            _profileInfo.Clear();
-            // The out argument replaces _profileInfo with the list read from the file.
-            if (CC.FlexiKey.XmlRW.LoadXml(fileName, out _profileInfo) == false)
+            List<CC.FlexiKey.ProfileInfo> loadedProfiles;
+            // The list read from the file replaces the contents of _profileInfo only on success.
+            if (CC.FlexiKey.XmlRW.LoadXml(fileName, out loadedProfiles) == false)
             {
                 return false;
             }
             // A file with no profiles counts as a failure, so Init creates a default profile
             // instead.
-            if (_profileInfo.Count == 0)
+            if (loadedProfiles.Count == 0)
             {
                 return false;
             }
+            _profileInfo.Clear();
+            _profileInfo.AddRange(loadedProfiles);
             return true;
         }
 
@@ -670,10 +672,10 @@ namespace CC
                     }
                 }
             }
-            // The whole list is written and the driver is then reloaded from the selected profile,
-            // so every save also pushes to the driver.
+            // The whole list is written and the driver is then reloaded from the selected profile
+            // when that profile is stored.
             CC.FlexiKey.XmlRW.Save2Xml(_profileInfo, filename);
-            Set_Filiter_Driver();
+            if (_profileInfo.Count > 0 && listBox_profile.SelectedIndex < _profileInfo.Count) Set_Filiter_Driver();
         }
 
         /// <summary>
@@ -733,6 +735,7 @@ namespace CC
                         {
                             myKeyInfo[index].TextContent = loadInfo.TextContent;
                         }
+                        myKeyInfo[index].Tip = loadInfo.Tip;
                         foreach (CheckBox cb in canvas_kb.Children )
                         {
                             if (cb.Name == myKeyInfo[index].CheckBoxName)
@@ -1119,8 +1122,10 @@ namespace CC
             }
 
             _profileInfo.RemoveAt(listBox_profile.SelectedIndex);
-            // After removal, profile 0 becomes the selected one.
+            // After removal, profile 0 becomes the selected one. iNowIndex is set to it first, so
+            // the selection the rebuild raises saves nothing over another profile.
             _profileInfo[0].IsSelected = true;
+            iNowIndex = 0;
 
             // Rebuilding the rows selects the profile marked IsSelected and loads it.
             Update_Profile_List();
@@ -1144,6 +1149,7 @@ namespace CC
                 {
                     // An import replaces all profiles rather than adding to them. On success the
                     // result is written to the working file at once.
+                    iNowIndex = _profileInfo.FindIndex(info => info.IsSelected);
                     Update_Profile_List();
                     CC.FlexiKey.XmlRW.Save2Xml(_profileInfo, xmlFileName);
                 }
@@ -1247,6 +1253,7 @@ namespace CC
             {
                 CC.UControl.UserControl_profile newProfile = new CC.UControl.UserControl_profile();
                 newProfile.T_porfileName.Text = _profileInfo[i].ProfileName;
+                newProfile.ImageFileName = _profileInfo[i].ProfileIconPath;
                 listBox_profile.Items.Add(newProfile);
             }
             listBox_profile.Focus();
@@ -1747,13 +1754,14 @@ namespace CC
     /// </summary>
     private void Load_Action_UI(string CheckBoxName)
     {
-        // Keys without a KeyInfo entry return here with no panel loaded.
+        // Keys without a KeyInfo entry set KeyInfo_CurrentIndex to -1 and return here with no
+        // panel loaded.
         int index = myKeyInfo.FindIndex(key => key.CheckBoxName.Equals(CheckBoxName));
+        KeyInfo_CurrentIndex = index;
         if (index == -1)
         {
             return;
         }
-        KeyInfo_CurrentIndex = index;
         
         T_Tooltip.Visibility = Visibility.Visible;
         grid_TB_tooltip.Visibility = Visibility.Visible;
@@ -2113,8 +2121,13 @@ namespace CC
     private void BTN_Delete_KeyGroup_Click(object sender, RoutedEventArgs e)
     {
         int Key_num = listBox_ExpressKey.SelectedIndex;
+        for (int g = 0; g < list_KeyGroups.Count; g++)
+        {
+            if (list_KeyGroups[g].BTN_Delete_KeyGroup == sender) Key_num = g;
+        }
+        if (Key_num == -1) return;
         System.Console.WriteLine("Delete ");
-        // Removes every entry of the selected group. i steps back after each removal so the entry
+        // Removes every entry of the clicked row's group. i steps back after each removal so the entry
         // that moves into its place is not skipped.
         for (int i = 0; i < myKeyInfo[KeyInfo_CurrentIndex].MacroKey.Count; i++)
         {
@@ -2881,7 +2894,7 @@ namespace CC
         {
             if (cb.ToolTip == null)
             {
-                return;
+                continue;
             }
             if (string.Compare(cb.ToolTip.ToString(), "0" + " time") == 0)
             {
