@@ -507,7 +507,7 @@ namespace CC
             }
             // The slider value is an index into this list and is kept in step with the combo's
             // SelectedIndex by the handlers below.
-            slider_CoreInc.Maximum = Minc_SupportList.Count;
+            slider_CoreInc.Maximum = Minc_SupportList.Count - 1;
 
             T_CoreIncMin.Text = Minc_SupportList[0].ToString();
             T_CoreIncMax.Text = Minc_SupportList[Minc_SupportList.Count - 1].ToString();
@@ -520,7 +520,7 @@ namespace CC
             {
                 VRAMinc_SupportList.Add(i);
             }
-            slider_VRAMInc.Maximum = VRAMinc_SupportList.Count;
+            slider_VRAMInc.Maximum = VRAMinc_SupportList.Count - 1;
 
             T_MEMIncMin.Text = VRAMinc_SupportList[0].ToString();
             T_MEMIncMax.Text = VRAMinc_SupportList[VRAMinc_SupportList.Count - 1].ToString();
@@ -534,12 +534,13 @@ namespace CC
                 {
                     GPU1_Minc_SupportList.Add(i);
                 }
-                slider_CoreInc1.Maximum = GPU1_Minc_SupportList.Count;
+                slider_CoreInc1.Maximum = GPU1_Minc_SupportList.Count - 1;
 
                 T_CoreIncMin1.Text = GPU1_Minc_SupportList[0].ToString();
                 T_CoreIncMax1.Text = GPU1_Minc_SupportList[GPU1_Minc_SupportList.Count - 1].ToString();
 
                 comboBox_GPUMinc1.ItemsSource = GPU1_Minc_SupportList;
+                Set_GPU_Number(1);
                 comboBox_GPUMinc1.Text = Get_GPU_Overclock_range().ToString();
 
                 List<decimal> GPU1_VRAMinc_SupportList = new List<decimal>();
@@ -547,13 +548,14 @@ namespace CC
                 {
                     GPU1_VRAMinc_SupportList.Add(i);
                 }
-                slider_VRAMInc1.Maximum = GPU1_VRAMinc_SupportList.Count;
+                slider_VRAMInc1.Maximum = GPU1_VRAMinc_SupportList.Count - 1;
 
                 T_MEMIncMin1.Text = GPU1_VRAMinc_SupportList[0].ToString();
                 T_MEMIncMax1.Text = GPU1_VRAMinc_SupportList[GPU1_VRAMinc_SupportList.Count - 1].ToString();
 
                 comboBox_VRAMinc1.ItemsSource = GPU1_VRAMinc_SupportList;
                 comboBox_VRAMinc1.Text = Get_Memory_range().ToString();
+                Set_GPU_Number(0);
                 // With two or more GPUs, SP_G0 is dropped. With one GPU, SP_G2 is dropped.
                 SP_GPUOC.Children.Remove(SP_G0);
             }
