@@ -773,7 +773,7 @@ namespace CC
             {
                 return;
             }
-            Global.garnelia_msg.SendToHKTray(261, (byte)0, (byte)slider_FAN_AutoOffset.Value);
+            Global.garnelia_msg.SendToHKTray(261, (byte)(Global.RW_REG.FanOCMode == 0 ? 0 : 2), (byte)slider_FAN_AutoOffset.Value);
         }
 
         private void comboBox_FanAutoOffset_SelectionChanged(object sender, SelectionChangedEventArgs e)
