@@ -145,6 +145,7 @@ namespace CC
                     if (XTUInfo.TuningControls.Find(x => x.Id == 47) != null)
                     {
                         tmpValue = XTUInfo.TuningControls.Find(x => x.Id == 47).ActiveValue;
+                        tmpList = XTUInfo.TuningControls.Find(x => x.Id == 47).SupportedValues;
                     }
                     else
                     {
@@ -152,10 +153,10 @@ namespace CC
                         // e.g. 95000 becomes 95.
                         tmpValue = (decimal)XTUInfo.myCPUData.PL2_Default / 1000;
                     }
-                    if (tmpValue == tmpList[0])
+                    if (XTUInfo.TuningControls.Find(x => x.Id == 47) != null && tmpValue == tmpList[0])
                     {
                         comboBox_CPUPL2Minc.Text = XTUInfo.myCPUData.PL2_Default.ToString();
-                        XTUInfo.myCPUData.Current_PL2 = (int)XTUInfo.myCPUData.PL2_Default;
+                        XTUInfo.myCPUData.Current_PL2 = (decimal)XTUInfo.myCPUData.PL2_Default / 1000;
                     }
                     else
                     {
@@ -295,7 +296,7 @@ namespace CC
                 }
                 if (XTUInfo.myCPUData.Current_Voltage_mode)
                 {
-                    XTUInfo.myCPUData.Current_Voltage_override = (int)tmpValue;
+                    XTUInfo.myCPUData.Current_Voltage_override = tmpValue;
                 }
                 else
                 {
