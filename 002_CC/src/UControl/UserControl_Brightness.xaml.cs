@@ -153,6 +153,9 @@ namespace CC.UControl {
             }
 
             set_value_UI(value);
+
+            Brightness brightness = new Brightness();
+            brightness.Write_Brightness(value);
         }
 
         public void SetBackLightOFF() {
