@@ -48,6 +48,7 @@ namespace CC.UControl {
             // Yes or No.
             BTN_OK.Content = Global.MultiLang.Translation("_OK");
             BTN_Cancel.Content = Global.MultiLang.Translation("_Cancel");
+            BTN_Cancel.Visibility = Visibility.Visible;
             switch (icon) {
                 case 0:
                     Image_dialog_restart.Visibility = Visibility.Hidden;
