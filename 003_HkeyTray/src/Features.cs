@@ -1732,6 +1732,7 @@ namespace HkeyTray
             // treats any running program as a change.
             SetAPPStatus(0);
             NBCStatus = 0;
+            Limit_CPU = false;
             Limit_GPU = false;
             Limit_GPUTrubo = false;
         }
