@@ -467,8 +467,8 @@ namespace HkeyTray
         {
            
             string regPath = "HKEY_CURRENT_USER\\Software\\ControlCenter2.0\\GPU";
-            byte[] contents = new byte[128];
-            GetPrivateProfileSection(section, contents, 128, path);  
+            byte[] contents = new byte[32767 * 2];
+            GetPrivateProfileSection(section, contents, contents.Length / 2, path);  
 
             // The section arrives as "key=value" entries separated by '\0', followed by zeros.
             // Trimming the zeros before splitting keeps empty entries out: "KEY1=100\0KEY2=80\0\0"
