@@ -149,7 +149,7 @@ namespace HkeyTray
                     if (devdata.classGuid == AudioGuid)
                     {
                         string ComponetId = GetStringPropertyForDevice(devInfo, devdata, 1 /*SPDRP_HARDWAREID*/);
-                        if (ComponetId.Contains("HDAUDIO"))
+                        if (ComponetId != null && ComponetId.Contains("HDAUDIO"))
                         {
                             int CmStatus = 0;
                             int statutcode = 0;
@@ -218,15 +218,15 @@ namespace HkeyTray
                 buffer = Marshal.AllocHGlobal(size);
                 needed = 0;
                 // needed receives the property's byte count, which sizes the copy below.
-                SetupDiGetDeviceRegistryPropertyW(info, ref devdata, (uint)propId, out proptype, buffer, size, ref needed);
-                Byte[] bytes = new byte[needed];
-                Marshal.Copy(buffer, bytes, 0, (int)needed);
-                int lasterr = Marshal.GetLastWin32Error();
+                bool ok = SetupDiGetDeviceRegistryPropertyW(info, ref devdata, (uint)propId, out proptype, buffer, size, ref needed);
+                int lasterr = ok ? 0 : Marshal.GetLastWin32Error();
                 if (lasterr == ERROR_INVALID_DATA)
                 {
                     return null;
                 }
                 CheckError("SetupDiGetDeviceProperty", lasterr);
+                Byte[] bytes = new byte[needed];
+                Marshal.Copy(buffer, bytes, 0, (int)needed);
                 // A hardware ID list is a multi-string. GetString keeps the embedded nulls, so
                 // Contains searches every ID in it.
                 return Encoding.Unicode.GetString(bytes);
