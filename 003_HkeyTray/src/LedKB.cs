@@ -164,13 +164,13 @@ namespace HkeyTray
             _myKB._iKbAutoLightBar = (int)Registry.GetValue(@"HKEY_CURRENT_USER\Software\ControlCenter2.0\LED", "AutoLightBar", _myKB._iKbAutoLightBar);
 
             // Colours must be "R_G_B" strings, as written by WrirteReg.
-            _myKB.left = StringToColor((string)Registry.GetValue(@"HKEY_CURRENT_USER\Software\ControlCenter2.0\LED", "KbLeft", _myKB.left));
-            _myKB.mid = StringToColor((string)Registry.GetValue(@"HKEY_CURRENT_USER\Software\ControlCenter2.0\LED", "KbMid", _myKB.mid));
-            _myKB.right = StringToColor((string)Registry.GetValue(@"HKEY_CURRENT_USER\Software\ControlCenter2.0\LED", "KbRight", _myKB.right));
-            _myKB.all = StringToColor((string)Registry.GetValue(@"HKEY_CURRENT_USER\Software\ControlCenter2.0\LED", "KbAll", _myKB.all));
-            _myKB.TP = StringToColor((string)Registry.GetValue(@"HKEY_CURRENT_USER\Software\ControlCenter2.0\LED", "KbTp", _myKB.TP));
-            _myKB.LOGO = StringToColor((string)Registry.GetValue(@"HKEY_CURRENT_USER\Software\ControlCenter2.0\LED", "KbLogo", _myKB.LOGO));
-            _myKB.LightBar = StringToColor((string)Registry.GetValue(@"HKEY_CURRENT_USER\Software\ControlCenter2.0\LED", "KbLightbar", _myKB.LightBar));
+            _myKB.left = StringToColor((string)Registry.GetValue(@"HKEY_CURRENT_USER\Software\ControlCenter2.0\LED", "KbLeft", ColorToString(_myKB.left)));
+            _myKB.mid = StringToColor((string)Registry.GetValue(@"HKEY_CURRENT_USER\Software\ControlCenter2.0\LED", "KbMid", ColorToString(_myKB.mid)));
+            _myKB.right = StringToColor((string)Registry.GetValue(@"HKEY_CURRENT_USER\Software\ControlCenter2.0\LED", "KbRight", ColorToString(_myKB.right)));
+            _myKB.all = StringToColor((string)Registry.GetValue(@"HKEY_CURRENT_USER\Software\ControlCenter2.0\LED", "KbAll", ColorToString(_myKB.all)));
+            _myKB.TP = StringToColor((string)Registry.GetValue(@"HKEY_CURRENT_USER\Software\ControlCenter2.0\LED", "KbTp", ColorToString(_myKB.TP)));
+            _myKB.LOGO = StringToColor((string)Registry.GetValue(@"HKEY_CURRENT_USER\Software\ControlCenter2.0\LED", "KbLogo", ColorToString(_myKB.LOGO)));
+            _myKB.LightBar = StringToColor((string)Registry.GetValue(@"HKEY_CURRENT_USER\Software\ControlCenter2.0\LED", "KbLightbar", ColorToString(_myKB.LightBar)));
         }
 
         /// <summary>

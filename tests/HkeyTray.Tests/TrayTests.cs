@@ -98,6 +98,10 @@ public class TrayTests
         Assert.Equal(0, Global.myDevice.myEC.FanMode);
         Assert.Equal("255_0_0", Registry.GetValue(Root + "\\LED", "KbLeft", null));
         Assert.NotNull(Registry.CurrentUser.OpenSubKey("Software\\ControlCenter2.0\\entertainment"));
+
+        Registry.CurrentUser.OpenSubKey("Software\\ControlCenter2.0\\LED", true).DeleteValue("KbLogo");
+        Start(2, false);
+        Assert.Equal(255, Global.myDevice.myLedKB.DataToArray()[1]);
     }
 
     [Fact]
