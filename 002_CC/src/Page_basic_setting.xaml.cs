@@ -4,6 +4,7 @@ using System.Windows;
 using System.Windows.Controls;
 using System.Windows.Media.Imaging;
 using Microsoft.Win32;
+using static CC.Page_OSD;
 
 namespace CC
 {
@@ -406,7 +407,7 @@ namespace CC
         public void Open_UI()
         {
             // Pairs with the message sent in Close_UI.
-            Global.garnelia_msg.SendToHKTray(268);
+            Global.garnelia_msg.SendToHKTray(HotKeys.OpenSystemMonitorTab);
             main.Visibility = Visibility.Visible;
             OpenUIUpdate();
 
@@ -425,7 +426,7 @@ namespace CC
 
         public void Close_UI()
         {
-            Global.garnelia_msg.SendToHKTray(269);
+            Global.garnelia_msg.SendToHKTray(HotKeys.CloseSystemMonitorTab);
             Battery_timer.Stop();
             // A new delegate for the same method and target compares equal, so this removes the
             // handler added in Open_UI.
@@ -742,10 +743,10 @@ namespace CC
                 // offset.
                 if (Global.RW_REG.FanOCMode == 0)
                 {
-                    Global.garnelia_msg.SendToHKTray(261, (byte)0, (byte)slider_FAN_AutoOffset.Value);
+                    Global.garnelia_msg.SendToHKTray(HotKeys.Setting_FanCurveAve_value, (byte)0, (byte)slider_FAN_AutoOffset.Value);
                     return;
                 }
-                Global.garnelia_msg.SendToHKTray(261, (byte)2, (byte)slider_FAN_AutoOffset.Value);
+                Global.garnelia_msg.SendToHKTray(HotKeys.Setting_FanCurveAve_value, (byte)2, (byte)slider_FAN_AutoOffset.Value);
             }
         }
 
@@ -758,7 +759,7 @@ namespace CC
         {
             if (RB_Fan_Max.IsChecked == true)
             {
-                Global.garnelia_msg.SendToHKTray(261, (byte)1);
+                Global.garnelia_msg.SendToHKTray(HotKeys.Setting_FanCurveAve_value, (byte)1);
             }
         }
 
@@ -773,7 +774,7 @@ namespace CC
             {
                 return;
             }
-            Global.garnelia_msg.SendToHKTray(261, (byte)(Global.RW_REG.FanOCMode == 0 ? 0 : 2), (byte)slider_FAN_AutoOffset.Value);
+            Global.garnelia_msg.SendToHKTray(HotKeys.Setting_FanCurveAve_value, (byte)(Global.RW_REG.FanOCMode == 0 ? 0 : 2), (byte)slider_FAN_AutoOffset.Value);
         }
 
         private void comboBox_FanAutoOffset_SelectionChanged(object sender, SelectionChangedEventArgs e)
@@ -790,7 +791,7 @@ namespace CC
         {
             if (RB_Fan_Silent.IsChecked == true)
             {
-                Global.garnelia_msg.SendToHKTray(261, (byte)3);
+                Global.garnelia_msg.SendToHKTray(HotKeys.Setting_FanCurveAve_value, (byte)3);
             }
         }
     }

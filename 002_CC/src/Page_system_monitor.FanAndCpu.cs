@@ -8,6 +8,7 @@ using System.Windows;
 using System.Windows.Controls;
 using System.Windows.Input;
 using System.Windows.Media;
+using static CC.Page_OSD;
 
 
 namespace CC
@@ -112,7 +113,7 @@ namespace CC
             {
                 // A null selection converts to 0.
                 byte data = Convert.ToByte(comboBox_FanAutoOffset.SelectedValue);
-                Global.garnelia_msg.SendToHKTray(261,0x00,data);
+                Global.garnelia_msg.SendToHKTray(HotKeys.Setting_FanCurveAve_value,0x00,data);
             }
                 
         }
@@ -138,9 +139,9 @@ namespace CC
                 // Auto is sent as 0x00, or 0x02 while CPU_MEM_GPU_OCStatus is set, with the slider
                 // value as data.
                 if (!CPU_MEM_GPU_OCStatus)
-                    Global.garnelia_msg.SendToHKTray(261,0x00, (byte)slider_FAN_AutoOffset.Value);
+                    Global.garnelia_msg.SendToHKTray(HotKeys.Setting_FanCurveAve_value,0x00, (byte)slider_FAN_AutoOffset.Value);
                 else
-                    Global.garnelia_msg.SendToHKTray(261, 0x02, (byte)slider_FAN_AutoOffset.Value);
+                    Global.garnelia_msg.SendToHKTray(HotKeys.Setting_FanCurveAve_value, 0x02, (byte)slider_FAN_AutoOffset.Value);
 
             }
 
@@ -157,7 +158,7 @@ namespace CC
         {
             if (RB_FAN_max.IsChecked == true)
             {
-                Global.garnelia_msg.SendToHKTray(261, 0x01);
+                Global.garnelia_msg.SendToHKTray(HotKeys.Setting_FanCurveAve_value, 0x01);
             }
         }
 
@@ -172,7 +173,7 @@ namespace CC
         {
             if (RB_FAN_Maxq.IsChecked == true)
             {
-                Global.garnelia_msg.SendToHKTray(261, 0x05);
+                Global.garnelia_msg.SendToHKTray(HotKeys.Setting_FanCurveAve_value, 0x05);
             }
         }
 
@@ -189,7 +190,7 @@ namespace CC
             if (RB_FAN_custom.IsChecked == true)
             {
 
-                Global.garnelia_msg.SendToHKTray(261, 0x06);
+                Global.garnelia_msg.SendToHKTray(HotKeys.Setting_FanCurveAve_value, 0x06);
             }
         }
 
@@ -202,7 +203,7 @@ namespace CC
             UC_FanTable_CPU.Save_FanTable(1);
             UC_FanTable_GPU1.Save_FanTable(2);
             UC_FanTable_GPU2.Save_FanTable(3);
-            Global.garnelia_msg.SendToHKTray(261, 0x06);
+            Global.garnelia_msg.SendToHKTray(HotKeys.Setting_FanCurveAve_value, 0x06);
             BTN_SAVE_Fan.IsEnabled = false;
             SP_customFan1.IsEnabled = true;
 
@@ -235,7 +236,7 @@ namespace CC
             }
                 
 
-            Global.garnelia_msg.SendToHKTray(261, 0x06);
+            Global.garnelia_msg.SendToHKTray(HotKeys.Setting_FanCurveAve_value, 0x06);
             BTN_SAVE_Fan.IsEnabled = false;
         }
 
