@@ -661,9 +661,8 @@ namespace CC
 
         private IntPtr WndProc(IntPtr hwnd, int msg, IntPtr wParam, IntPtr lParam, ref bool handled)
         {
-            // This is read for every message, not only WM_COPYDATA. ExecMessageCommand branches
-            // on it when it runs on the worker thread: 2 means hotkey data and 3 means the
-            // keyboard LED array.
+            // ExecMessageCommand branches on the message's wParam when it runs on the worker
+            // thread: 2 means hotkey data and 3 means the keyboard LED array.
             int msgWParam = wParam.ToInt32();
             // 0x4A is WM_COPYDATA, which the tray service uses to pass hotkey and keyboard-light
             // data to this window.
@@ -687,7 +686,8 @@ namespace CC
                 // earlier one.
                 RtlMoveMemory(mydata, cds.lpData, (int)cds.cbData);
                 // Processing runs off the UI thread. Update_Event marshals every control change
-                // back through the dispatcher.
+                // back through the dispatcher. One worker at a time holds the lock, so each reads
+                // its own message's wParam and command.
                 Thread t2 = new Thread(() =>
                 {
                     lock (msgLock)
