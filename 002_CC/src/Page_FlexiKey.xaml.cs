@@ -2120,15 +2120,10 @@ namespace CC
     /// </summary>
     private void BTN_Delete_KeyGroup_Click(object sender, RoutedEventArgs e)
     {
-        int Key_num = listBox_ExpressKey.SelectedIndex;
-        for (int g = 0; g < list_KeyGroups.Count; g++)
-        {
-            if (list_KeyGroups[g].BTN_Delete_KeyGroup == sender) Key_num = g;
-        }
-        if (Key_num == -1) return;
+        int Key_num = list_KeyGroups.FindIndex(group => group.BTN_Delete_KeyGroup == sender);
         System.Console.WriteLine("Delete ");
-        // Removes every entry of the clicked row's group. i steps back after each removal so the entry
-        // that moves into its place is not skipped.
+        // Removes every entry of the clicked row's group. i steps back after each removal so the
+        // entry that moves into its place is not skipped.
         for (int i = 0; i < myKeyInfo[KeyInfo_CurrentIndex].MacroKey.Count; i++)
         {
             

@@ -213,8 +213,8 @@ namespace CC {
         /// Remove key group value and redefine all group index
         /// </summary>
         private void BTN_Delete_KeyGroup_Click(object sender, RoutedEventArgs e) {
-            // Removes every entry of the clicked row's group, then renumbers the later groups so the
-            // numbers stay contiguous. With groups 0,1,2,3, deleting 1 gives 0,2,3, and then
+            // Removes every entry of the clicked row's group, then renumbers the later groups so
+            // the numbers stay contiguous. With groups 0,1,2,3, deleting 1 gives 0,2,3, and then
             // 0,1,2.
             Console.WriteLine("Delete ");
             int index = listBox_ExpressKey.SelectedIndex;
