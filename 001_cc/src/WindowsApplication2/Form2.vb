@@ -13,8 +13,7 @@ Partial Public Class Form2
     Dim infobtnclr As Integer
 
     Private Sub Form2_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Load
-        ' Relative path, resolved against the working directory, not StartupPath.
-        helptitle.Image = New Bitmap("helptitle.png")
+        helptitle.Image = New Bitmap(Application.StartupPath + "/helptitle.png")
 
         Try
             Dim x As Integer = 0
