@@ -50,7 +50,7 @@ Partial Public Class Form6
     End Sub
 
     Private Sub restorebutton_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles restorebutton.Click
-        If IO.File.Exists("ccbackup.mdb") Then
+        If IO.File.Exists(strSrcFile) Then
             CopyFileWithProgress(strSrcFile, strDesFile, restoreprogress)
         Else
             restorelabel.Text = "You cannot restore this database.  Either the database has never been backed up or the created backup file has been deleted."
