@@ -107,6 +107,8 @@ Public Class AddressBookTests
 
     <Fact>
     Public Sub BackupAndRestoreCopyTheDatabaseFile()
+        ' Started from another folder, the program still works on the files beside its exe.
+        Environment.CurrentDirectory = Path.GetTempPath()
         OpenBook().Close()
         Dim backup As New Form3
         Click(backup.backupbutton)

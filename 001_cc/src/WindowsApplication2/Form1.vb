@@ -72,9 +72,7 @@ Public Class Form1
 #Region " Private Subs "
     Private Sub Form1_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
 
-        ' This path resolves against the current working directory, unlike the StartupPath paths
-        ' elsewhere.
-        Me.titlepic.Image = New Bitmap("title.png")
+        Me.titlepic.Image = New Bitmap(Application.StartupPath + "/title.png")
         Dim image As Image = Image.FromFile(Application.StartupPath + "/title.png")
         'Preferences Setup
         If System.IO.File.Exists(prefs) = False Then

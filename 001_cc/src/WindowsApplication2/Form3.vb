@@ -28,7 +28,7 @@ Public Class Form3
     End Sub
 
     Private Sub Form3_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
-        logopic.Image = New Bitmap("small.png")
+        logopic.Image = New Bitmap(Application.StartupPath + "/small.png")
         Try
             Dim j As Integer = 0
             ' Only the first ten lines of the preferences file are read. The first line holds the

@@ -16,9 +16,9 @@ Public Class Form5
 
     Private Sub Form5_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
         ' These images replace the ones embedded at design time.
-        abouttitle.Image = New Bitmap("abouttitle.png")
-        mbpic.Image = New Bitmap("mb.png")
-        logopic.Image = New Bitmap("small.png")
+        abouttitle.Image = New Bitmap(Application.StartupPath + "/abouttitle.png")
+        mbpic.Image = New Bitmap(Application.StartupPath + "/mb.png")
+        logopic.Image = New Bitmap(Application.StartupPath + "/small.png")
         Try
             Dim j As Integer = 0
             ' This reads the same first ten preference lines as the backup dialog. The first line

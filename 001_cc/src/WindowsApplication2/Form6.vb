@@ -20,7 +20,7 @@ Partial Public Class Form6
     Dim prefs As String = Application.StartupPath + "\ccprefs.txt"
     Dim options(100) As String
     Private Sub Form6_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
-        logopic.Image = New Bitmap("small.png")
+        logopic.Image = New Bitmap(Application.StartupPath + "/small.png")
         ' Style 4 shows Yes/No buttons, and a result of 7 means the user chose No.
         Dim result As Integer = MsgBox("You will lose any new contacts added after last backup, do you want to procede?", 4 + 0, "WARNING")
         If result = 7 Then
