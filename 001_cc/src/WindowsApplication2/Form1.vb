@@ -73,7 +73,6 @@ Public Class Form1
     Private Sub Form1_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
 
         Me.titlepic.Image = New Bitmap(Application.StartupPath + "/title.png")
-        Dim image As Image = Image.FromFile(Application.StartupPath + "/title.png")
         'Preferences Setup
         If System.IO.File.Exists(prefs) = False Then
             Dim prefstream As System.IO.FileStream = System.IO.File.Create(prefs)
