@@ -15,7 +15,6 @@ Public Class AddressBookTests
         Next
         File.Delete(Path.Combine(Home, "ccprefs.txt"))
         File.Delete(Path.Combine(Home, "ccbackup.mdb"))
-        Environment.CurrentDirectory = Home
     End Sub
 
     Friend Shared Sub Click(ByVal button As Control)

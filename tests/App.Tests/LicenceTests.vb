@@ -11,7 +11,6 @@ Public Class LicenceTests
 
     Public Sub New()
         File.Delete(Settings)
-        Environment.CurrentDirectory = Application.StartupPath
     End Sub
 
     ''' <summary>
