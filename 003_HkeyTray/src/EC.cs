@@ -517,7 +517,7 @@ namespace HkeyTray
                     DebugLog.WriteDbgLog2Outlog("SetFanMode Silent");
                     break;
                 case 5:
-                    Global.wmi.SetWMI(121, 1, 4);
+                    Global.wmi.SetWMI(121, 1, 5);
                     DebugLog.WriteDbgLog2Outlog("SetFanMode MAXQ");
                     break;
                 case 6:

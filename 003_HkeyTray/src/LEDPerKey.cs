@@ -530,15 +530,15 @@ namespace HkeyTray
         }
         public int Get_KB_R(string part)
         {
-            return Convert.ToInt32(Registry.GetValue(Global.KB_reg_path + part, "R", "0").ToString());
+            return Convert.ToInt32(Registry.GetValue(Global.KB_reg_path + @"\" + part, "R", "0").ToString());
         }
         public int Get_KB_G(string part)
         {
-            return Convert.ToInt32(Registry.GetValue(Global.KB_reg_path + part, "G", "0").ToString());
+            return Convert.ToInt32(Registry.GetValue(Global.KB_reg_path + @"\" + part, "G", "0").ToString());
         }
         public int Get_KB_B(string part)
         {
-            return Convert.ToInt32(Registry.GetValue(Global.KB_reg_path + part, "B", "0").ToString());
+            return Convert.ToInt32(Registry.GetValue(Global.KB_reg_path + @"\" + part, "B", "0").ToString());
         }
 
         /// <summary>

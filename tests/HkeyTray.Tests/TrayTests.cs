@@ -135,6 +135,11 @@ public class TrayTests
         Registry.SetValue(Root + "\\wmi", "WMI_13", package13);
         Global.features.CheckNV_MaxQ();
         Assert.Equal(5, Global.myDevice.myEC.FanMode);
+
+        // A saved Max mode is started as MAXQ, which reaches the firmware as 5.
+        Registry.SetValue(Root + "\\EC", "FanMode", 1);
+        Start(2, false);
+        Assert.Equal(5u, Read(121, 1));
     }
 
     [Fact]
@@ -158,6 +163,10 @@ public class TrayTests
 
         Send(542);
         Assert.Equal(10, Global.myDevice.myLedKB.DataToArray()[1]);
+
+        LEDPerKey perKey = Global.myDevice.myLEDPerKey;
+        perKey.Set_KB_RGB("Left", 1, 2, 3);
+        Assert.Equal(new[] { 1, 2, 3 }, new[] { perKey.Get_KB_R("Left"), perKey.Get_KB_G("Left"), perKey.Get_KB_B("Left") });
     }
 
     [Fact]
